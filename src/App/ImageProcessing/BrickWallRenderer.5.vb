@@ -1,0 +1,221 @@
+Imports System.Windows.Media.Imaging
+Imports Helpers
+
+Namespace App.ImageProcessing
+Partial Friend Module BrickWallRenderer
+
+    ''' <summary>
+    ''' Not assigned in this method. It must be set before any random branch runs.
+    ''' </summary>
+    Private _random As Random
+    Private _forceCount As Short
+
+    ''' <summary>
+    ''' Picks Texture2Source or TextureImage for one stone. VB's And evaluates every operand, so a
+    ''' zero randommodulo throws even when an earlier test is False. SecStoneGap must also be
+    ''' nonzero wherever ChB_SecStone is the active mode.
+    ''' </summary>
+    Private Function ChooseStoneImage(ColNum As Short, RowNum As Short, Correction As Short, odd As Boolean, randommodulo As Short, SecStoneGap As Short) As WriteableBitmap
+
+        Dim Temp As WriteableBitmap = AppState.TextureImage
+        ' CShort rounds the slider value. Below 5, the random branches never pick the secondary
+        ' image.
+        Dim Chance As Short = CShort(AppState.MainWindow.Sld_Occur.Value)
+        Dim RanVar As Short
+
+        ' Without this checkbox or a loaded second texture, every stone gets the main image.
+        If AppState.MainWindow.ChB_UseSecCol.IsChecked = True And AppState.Texture2Source IsNot Nothing Then
+
+            If AppState.MainWindow.ChB_UseBorderStone.IsChecked = True Then
+
+                If AppState.MainWindow.ChB_SecRow.IsChecked = True Then
+
+                    If AppState.MainWindow.ChB_Random.IsChecked = True Then
+
+                        ' Next(100) yields 0 to 99. Accepting only 5 to Chance gives Chance minus
+                        ' 4 percent; for example, Chance 30 accepts 26 of the 100 values.
+                        RanVar = CShort(_random.Next(100))
+
+                        ' A positive _forceCount lets every column qualify, not only multiples of
+                        ' randommodulo.
+                        If RanVar <= Chance And RanVar >= 5 And ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
+
+                        ' Correction shifts which rows match. With SecStoneGap 3 and Correction 1,
+                        ' rows 2, 5 and 8 qualify.
+                        If ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) And (((RowNum + Correction) Mod SecStoneGap) = 0) Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    Else
+
+                        If (ColNum Mod randommodulo = 0) Or (_forceCount > 0) Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    End If
+
+                Else
+
+                    If AppState.MainWindow.ChB_Random.IsChecked = True Then
+
+                        RanVar = CShort(_random.Next(100))
+
+                        If RanVar <= Chance And RanVar >= 5 Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
+
+                        ' Unlike the secondary-row branches, Correction is not added here.
+                        If (RowNum Mod SecStoneGap = 0) Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    Else
+
+                        ' With border stones on and no other mode, odd alone decides.
+                        If odd Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    End If
+
+                End If
+
+            Else
+
+                ' Without border stones, odd positions always get the main image.
+                If AppState.MainWindow.ChB_SecRow.IsChecked = True Then
+
+                    If AppState.MainWindow.ChB_Random.IsChecked = True Then
+
+                        RanVar = CShort(_random.Next(100))
+
+                        If RanVar <= Chance And RanVar >= 5 And odd = False And ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
+
+                        If ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) And odd = False And (((RowNum + Correction) Mod SecStoneGap) = 0) Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    Else
+
+                        If ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) And odd = False Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    End If
+
+                Else
+
+                    If AppState.MainWindow.ChB_Random.IsChecked = True Then
+
+                        RanVar = CShort(_random.Next(100))
+
+                        If RanVar <= Chance And RanVar >= 5 And odd = False Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
+
+                        If (RowNum Mod SecStoneGap = 0) And odd = False Then
+
+                            Temp = AppState.Texture2Source
+
+                        Else
+
+                            Temp = AppState.TextureImage
+
+                        End If
+
+                    Else
+
+                        ' With no mode selected and no border stones, the secondary image is never
+                        ' used.
+                        Temp = AppState.TextureImage
+
+                    End If
+
+                End If
+
+            End If
+
+        Else
+
+            Temp = AppState.TextureImage
+
+        End If
+
+        Return Temp
+
+    End Function
+
+End Module
+End Namespace
