@@ -25,7 +25,7 @@ Public Class Class_Shorthelp
     ''' An index that is out of range or of the wrong type returns Nothing instead of throwing.
     ''' Index is untyped, so it is bound at run time.
     ''' </summary>
-    Default Public ReadOnly Property Picture(ByVal Index) As Windows.Media.Imaging.BitmapSource
+    Default Public ReadOnly Property Picture(ByVal Index) As System.Windows.Media.Imaging.BitmapSource
         Get
             Try
                 Return Me.m_Pictures(Index).Image

@@ -74,7 +74,7 @@ Public Class Class_StructDefinition
 
     Public ReadOnly Property StartDelta() As Double
         Get
-            Return m_Rows(m_RowIndex).Delta
+            Return m_Rows(m_RowIndex).StartDelta
         End Get
     End Property
     ''' <summary>

@@ -1,0 +1,103 @@
+Imports Brick
+Imports Xunit
+
+Public Class StructureTests
+
+    <Fact>
+    Public Sub DefinitionParsesRowsAndWrapsItsCursors()
+        Dim Def As New Class_StructDefinition("Test", "1.5,2|3;4,4")
+        Assert.Equal(2, Def.Rows)
+        Assert.Equal(1.5, Def.StartDelta)
+        Assert.Equal(2.0, Def.Length)
+        Def.NextLength()
+        Assert.Equal(3.0, Def.Length)
+        Def.NextLength()
+        Assert.Equal(2.0, Def.Length)
+        Assert.Equal(3.0, Def.PreviousLength)
+        Def.NextRow()
+        Assert.Equal(4.0, Def.StartDelta)
+        Assert.Equal(New List(Of Double) From {2, 3}, Def.Previous_Cycle)
+        Def.NextRow()
+        Assert.Equal(0, Def.RowIndex)
+    End Sub
+
+    <Fact>
+    Public Sub RowDataTakesAQuarterForAnUnreadablePart()
+        Assert.Equal(New List(Of Double) From {1, 0.25, 2}, New RowData(0, "1|x|2").Cycle)
+    End Sub
+
+    Private Shared Function Build(ByVal Closure As Class_StructureRuns.WallClosure) As Class_StructureRuns
+        ' Width 106 with joint 2 gives a module of (106 - 6) / 4 + 2 = 27.
+        Dim Runs As New Class_StructureRuns(Closure, 2, 106, 600, New Class_StructDefinition("Running Bond", "4,4;2,4"))
+        Assert.True(Runs.StructureWidth > 0)
+        Return Runs
+    End Function
+
+    <Theory>
+    <InlineData(Class_StructureRuns.WallClosure.MatchingEdge)>
+    <InlineData(Class_StructureRuns.WallClosure.Symetric)>
+    <InlineData(Class_StructureRuns.WallClosure.Cut)>
+    <InlineData(Class_StructureRuns.WallClosure.BrickUp)>
+    <InlineData(Class_StructureRuns.WallClosure.TileAble)>
+    <InlineData(Class_StructureRuns.WallClosure.OverEdge)>
+    Public Sub EveryClosureBuildsOneRunPerDefinitionRow(ByVal Closure As Class_StructureRuns.WallClosure)
+        Dim Runs As Class_StructureRuns = Build(Closure)
+        Assert.Equal(2, Runs.Count)
+        For Each Run As List(Of Double) In Runs
+            Assert.True(Run.Count > 2)
+            For Each Piece As Double In Run.Skip(1)
+                Assert.True(Piece > 0)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RowsStartWithTheirDeltaInModules()
+        Dim Runs As Class_StructureRuns = Build(Class_StructureRuns.WallClosure.MatchingEdge)
+        Assert.Equal(0.0, Runs(0)(0))
+        Assert.Equal(4 * 27.0, Runs(0)(1))
+        Assert.Equal(2 * 27.0, Runs(1)(1))
+        ' Symetric rows open with one joint as their tile-able offset.
+        Assert.Equal(2.0, Build(Class_StructureRuns.WallClosure.Symetric)(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub GetNextRunReportsStartAndEndAndWrapsToRowZero()
+        Dim Runs As New Class_StructureRuns(New List(Of List(Of Double)) From {
+            New List(Of Double) From {0, 10, 20},
+            New List(Of Double) From {5, 30}})
+        Assert.Equal(0.0, Runs.GetNextRun)
+        Assert.True(Runs.IsStartDelta)
+        Assert.Equal(10.0, Runs.GetNextRun)
+        Assert.True(Runs.IsStartRun)
+        Assert.False(Runs.IsEndRun)
+        Assert.Equal(19.0, Runs.GetNextRun(1))
+        Assert.False(Runs.IsStartRun)
+        Assert.True(Runs.IsEndRun)
+        Assert.Equal(5.0, Runs.GetNextRun)
+        Assert.False(Runs.IsEndRun)
+        Assert.Equal(30.0, Runs.GetNextRun)
+        Assert.True(Runs.IsEndRun)
+        Assert.Equal(0.0, Runs.GetNextRun)
+        Assert.True(Runs.IsStartDelta)
+        Assert.Equal(0.0, Runs.ActualRun)
+        Assert.Equal(20.0, Runs.EndRun)
+        Assert.Null(Runs(5))
+    End Sub
+
+    <Fact>
+    Public Sub ArcFromPitchAndSpan()
+        Dim Arc As New Class_ArcSegmentCalc
+        Arc.Calculate(20, 100)
+        ' Radius 72.5 and a half-angle of about 43.6 degrees around 270, kept as whole numbers.
+        Assert.Equal(72, CInt(Arc.Radius))
+        Assert.InRange(CInt(Arc.StartAngle), 226, 227)
+        Assert.InRange(CInt(Arc.EndAngle), 313, 314)
+        ' A pitch above half the span has no arc: radius -1, both angles on the middle.
+        Arc.Calculate(60, 100, 90)
+        Assert.Equal(-1, CInt(Arc.Radius))
+        Assert.Equal(90, CInt(Arc.StartAngle))
+        Assert.Equal(90, CInt(Arc.EndAngle))
+    End Sub
+
+End Class
