@@ -21,7 +21,7 @@ Public Class Application
         Dim app As New Application
 
         app.InitializeComponent()
-        app.Run()
+        app.Run(New Window_Brick)
     End Sub
 End Class
 End Namespace

@@ -11,7 +11,7 @@ Public Class HelpWindow
 
     Private Sub Window_Help_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
-        AppState.W_Help = Nothing
+        AppState.HelpWin = Nothing
 
     End Sub
 
@@ -40,7 +40,7 @@ Public Class HelpWindow
                 stack = New StackPanel()
                 txtBlc = New TextBlock()
                 txtBlc.Margin = New Thickness(2, 1, 2, 1)
-                txtBlc.HorizontalAlignment = Windows.HorizontalAlignment.Left
+                txtBlc.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
                 stack.Orientation = Orientation.Horizontal
                 stack.Children.Add(txtBlc)
                 txtBlc.Text = item.Text
@@ -74,7 +74,7 @@ Public Class HelpWindow
                 stack = New StackPanel()
                 txtBlc = New TextBlock()
                 txtBlc.Margin = New Thickness(2, 1, 2, 1)
-                txtBlc.HorizontalAlignment = Windows.HorizontalAlignment.Left
+                txtBlc.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
                 stack.Orientation = Orientation.Horizontal
                 stack.Children.Add(txtBlc)
                 txtBlc.Text = item.Text

@@ -146,6 +146,19 @@ Partial Public Class Window_Brick
     End Sub
 
     ''' <summary>
+    ''' A double click on CB_Setting starts editing a preset name: the box becomes editable and the
+    ''' save and cancel buttons show. SaveSetting and OnCancelSettingClick end it.
+    ''' </summary>
+    Private Sub OnSettingDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles CB_Setting.MouseDoubleClick
+
+        AppState.IsEditingSetting = True
+        Btn_Cancel.Visibility = Visibility.Visible
+        Btn_SaveSetting.Visibility = Visibility.Visible
+        CB_Setting.IsEditable = True
+
+    End Sub
+
+    ''' <summary>
     ''' No preset is loaded while AppState.FirstOpen is set, so filling the list at startup does not
     ''' load a preset. An index of -1 means the selection was cleared.
     ''' </summary>
@@ -170,7 +183,7 @@ Partial Public Class Window_Brick
 
         Dim ValueSetting As Class_ValueSetting = TB_ShadWidth.Tag
 
-        AppState.OverWriteValue(sender, "xx1")
+        AppState.RestrictText(sender)
 
         If TB_Corner.Text > 0 Then
             ValueSetting.MaxVal = 2 * TB_Corner.Text

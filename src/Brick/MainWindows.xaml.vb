@@ -68,10 +68,10 @@ Partial Public Class Window_Brick
     End Sub
 
     ''' <summary>
-    ''' This and the other ToolTipPos relays only pass the event to the shared placement helper.
+    ''' This and the other tooltip relays only pass the event to the shared tooltip helper.
     ''' </summary>
     Private Sub ShowToolTipRelay01(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Sld_Ilum.ToolTipOpening
-        ToolTipPos(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub OnIlluminationValueChanged(ByVal o As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles Sld_Ilum.ValueChanged
@@ -100,7 +100,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ShowToolTipRelay02(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles ChB_HeightVar.ToolTipOpening
-        ToolTipPos(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub OnDoubleRowUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_HeightVar.Unchecked
@@ -114,7 +114,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ShowToolTipRelay03(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles ChB_DoubleRow.ToolTipOpening
-        ToolTipPos(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub OnEvenDistUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_DoubleRow.Unchecked
@@ -151,11 +151,11 @@ Partial Public Class Window_Brick
     Friend Sub UpdateArcTypeLabels(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles CB_ArcType.SelectionChanged
         ' While settings load, the loaded radio and visibility states must not be overwritten by
         ' this handler.
-        If IsLoadingSettings Then Exit Sub
+        If SettingLoading Then Exit Sub
         If CB_ArcType.SelectedItem Is Nothing = False Then
             ' The arc entry forces span mode and shows the angle and preset controls. Every other
             ' type forces radius mode and hides them.
-            If CB_ArcType.SelectedItem = StringTable.GetString(17138) Then
+            If CB_ArcType.SelectedItem.Content = StringTable.GetString(17138) Then
                 Lbl_Radius.Content = "Arc Radius (Outside)"
                 RB_Span.Visibility = Visibility.Visible
                 Pnl_Angle.Visibility = Visibility.Visible
@@ -192,7 +192,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ShowToolTipRelay04(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles ChB_UseSecCol.ToolTipOpening
-        ToolTipPos(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub HideBorderStoneOptions(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_UseSecCol.Unchecked
@@ -201,11 +201,11 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub OnTextBoxMouseWheel(sender As Object, e As MouseWheelEventArgs) Handles TB_SCnt.MouseWheel
-        Call TextBox_MouseWheel_Down_Up(sender, e)
+        Call GeneralMouseWheel(sender, e)
     End Sub
 
     Private Sub OnTextBoxMouseWheelPreview(sender As Object, e As MouseWheelEventArgs) Handles TB_RCnt.MouseWheel
-        Call TextBox_MouseWheel_Down_Up(sender, e)
+        Call GeneralMouseWheel(sender, e)
     End Sub
 
     Private Sub OnSecStoneChecked(sender As Object, e As RoutedEventArgs) Handles ChB_Random.Checked
@@ -218,7 +218,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ShowToolTipRelay05(sender As Object, e As ToolTipEventArgs) Handles ChB_Random.ToolTipOpening
-        ToolTipPos(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub OnSecStoneUnchecked(sender As Object, e As RoutedEventArgs) Handles ChB_Random.Unchecked
@@ -282,7 +282,7 @@ Partial Public Class Window_Brick
 
     Private Sub OnPreviewKeyFilter01(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles TB_SCnt.PreviewKeyDown
         ' When the helper returns True, the key is marked handled and never reaches the box.
-        e.Handled = IsDoubleDecKeyPressed(sender, HotkeyScope.LostFocus, e.Key.ToString)
+        e.Handled = GeneralPreviewKeyDown(sender, HotkeyScope.LostFocus, e.Key.ToString)
     End Sub
 
     Private Sub ValidateNumericTextBox05(ByVal sender As System.Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TB_SCnt.TextChanged
@@ -290,7 +290,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub OnPreviewKeyFilter02(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles TB_RCnt.PreviewKeyDown
-        e.Handled = IsDoubleDecKeyPressed(sender, HotkeyScope.LostFocus, e.Key.ToString)
+        e.Handled = GeneralPreviewKeyDown(sender, HotkeyScope.LostFocus, e.Key.ToString)
     End Sub
 
     Private Sub ValidateNumericTextBox06(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TB_RCnt.TextChanged
@@ -298,55 +298,55 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ShowToolTipRelay06(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles CB_Structure.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay07(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_TW.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay08(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_TH.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay09(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_ShadWidth.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay10(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Sld_LightAlpha.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay11(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Sld_ShadAlpha.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay12(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_SWidth.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay13(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_SHeight.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay14(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_GH.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay15(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_GV.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay16(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_Rounding.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay17(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_Fase.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay18(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_Corner.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay19(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles ChB_EvenDist.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay20(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles ChB_DrawShad.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay21(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_OverlapX.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
     Private Sub ShowToolTipRelay22(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles TB_OverlapY.ToolTipOpening
-        Call ToolTipPos(sender, e)
+        Call AppState.OnToolTipOpening(sender, e)
     End Sub
 
 End Class

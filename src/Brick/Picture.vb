@@ -208,7 +208,7 @@ Public Class Picture
     ''' Nothing and sets HasError.
     ''' </summary>
     Public Function Create_NewPicture(ByVal SourcePicturePath As String, Optional ByVal WidthLimit As Short = 325, Optional ByVal Heightlimit As Short = 210) As BitmapSource
-        Dim Path As String() = Split(SourcePicturePath, "/")
+        Dim Path As String() = Split(SourcePicturePath, ".")
         Dim ImgFileName As String = LCase(Path(UBound(Path)))
         Dim file As FileStream = Nothing
         Dim dec As BitmapDecoder = Nothing
@@ -230,7 +230,7 @@ Public Class Picture
                     dec = New TiffBitmapDecoder(file, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
                 Case "tiff"
                     dec = New TiffBitmapDecoder(file, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
-                Case "png"
+                Case "png", "bwp"
                     dec = New PngBitmapDecoder(file, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
             End Select
 

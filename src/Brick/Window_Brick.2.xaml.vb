@@ -132,7 +132,7 @@ Partial Public Class Window_Brick
         SecStoneMemory.MylastLAlpha = Sld_LightAlpha.Value
         SecStoneMemory.mylastSAlpha = Sld_ShadAlpha.Value
         SecStoneMemory.mylastilumination = Sld_Ilum.Value
-        SecStoneMemory.mylastIsFase = RB_Span.IsChecked
+        SecStoneMemory.mylastSpanCalc = RB_Span.IsChecked
         SecStoneMemory.mylastIsFase = RB_Fase.IsChecked
         SecStoneMemory.mylastIsRound = RB_Rounding.IsChecked
         SecStoneMemory.mylastVarContour = ChB_VariateContour.IsChecked
@@ -205,13 +205,13 @@ Partial Public Class Window_Brick
 
         SecStoneMemory.mylastClosure = CB_Closure.SelectedItem.Content
 
-        SecStoneMemory.myLastProject = _LastProject
+        SecStoneMemory.myLastProject = ProjectAct
         SecStoneMemory.myLastTexture = LastPictureName
 
         SecStoneMemory.myLastStackCnt = Pictures.StackCount
 
         SecStoneMemory.mylastShowRef = ChB_ShowRef.IsChecked
-        SecStoneMemory.mylastVariance = _Variance
+        SecStoneMemory.mylastVariance = Irregularity
 
         ' Save is called only after every field above has been set, so one write holds the
         ' complete set. AfterSettingsSaved runs only after that write.
@@ -243,19 +243,19 @@ Partial Public Class Window_Brick
             ' Each slot has its own empty Catch. A missing or unreadable file leaves only that
             ' slot unloaded, and the remaining slots still load and the window still opens.
             Try
-                LoadTexture(TextureSlot.Color1, DataFolder & _ColTex1)
+                LoadTexture(TextureSlot.Color1, IO.Path.Combine(DataFolder, _ColTex1))
             Catch
             End Try
             Try
-                LoadTexture(TextureSlot.Groove, DataFolder & _GrooveTex)
+                LoadTexture(TextureSlot.Groove, IO.Path.Combine(DataFolder, _GrooveTex))
             Catch
             End Try
             Try
-                LoadTexture(TextureSlot.Color2, DataFolder & Texture2Path)
+                LoadTexture(TextureSlot.Color2, IO.Path.Combine(DataFolder, Texture2Path))
             Catch
             End Try
             Try
-                LoadTexture(TextureSlot.Color3, DataFolder & _ColTex3)
+                LoadTexture(TextureSlot.Color3, IO.Path.Combine(DataFolder, _ColTex3))
             Catch
             End Try
         End If
@@ -281,8 +281,8 @@ Partial Public Class Window_Brick
     End Sub
 
     ''' <summary>
-    ''' Clearing the groove texture also resets the colours and the stone height and width boxes,
-    ''' not just the groove image.
+    ''' Clearing the groove texture also resets the stone size limits and checks the stone height
+    ''' and width boxes against them, not just the groove image.
     ''' </summary>
     Private Sub ResetTextureInputs(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Btn_GrooveClear.Click
 
@@ -292,15 +292,14 @@ Partial Public Class Window_Brick
         MainImage = Nothing
         _GrooveTex = ""
         Lbl_Tex1.Content = ""
-        _GrooveTexPath = ""
 
         ' The size labels go back to their default texts because no texture is loaded.
         Lbl_GroovetexHeight.Content = Text_TexHeight
         Lbl_GroovetexWidth.Content = Text_TexWidth
-        ClearColors()
+        DoReset()
 
-        ClearControlData(TB_SHeight)
-        ClearControlData(TB_SWidth)
+        RestrictText(TB_SHeight)
+        RestrictText(TB_SWidth)
     End Sub
 
     ''' <summary>

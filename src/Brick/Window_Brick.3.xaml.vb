@@ -14,7 +14,7 @@ Partial Public Class Window_Brick
     Inherits System.Windows.Window
 
     ''' <summary>
-    ''' Clearing slot 2 empties its preview, source, path and labels, then DoReset and TBProtect run
+    ''' Clearing slot 2 empties its preview, source, path and labels, then DoReset and RestrictText run
     ''' so the size boxes are checked against limits that no longer count this texture.
     ''' </summary>
     Private Sub ResetTexture2(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_TexCol2Clear.Click
@@ -28,12 +28,12 @@ Partial Public Class Window_Brick
         Lbl_Coltex2Height.Content = "-"
         Lbl_Coltex2Width.Content = "-"
         Call DoReset()
-        Call TBProtect(TB_SHeight)
-        Call TBProtect(TB_SWidth)
+        Call RestrictText(TB_SHeight)
+        Call RestrictText(TB_SWidth)
 
     End Sub
     Private Sub OnPreviewMouseButton(ByVal e As Object, ByVal o As MouseButtonEventArgs) Handles Brd_ColTex3.MouseLeftButtonUp
-        Call BuildSelTexList(AppState.TextureSlot.ColorTex3)
+        Call LoadColTexture(TextureSlot.Color3)
     End Sub
     ''' <summary>
     ''' Same steps as ResetTexture2, applied to slot 3.
@@ -41,20 +41,20 @@ Partial Public Class Window_Brick
     Private Sub ResetTexture3(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_TexCol3Clear.Click
 
         Img_ColTex3.Source = Nothing
-        PREVIOUS_ColTex3 = Nothing
+        Texture3Source = Nothing
 
-        CURRENT_ColTex3 = ""
+        _ColTex3 = ""
         Texture4Label.Content = ""
         Texture3Name = ""
         Lbl_Coltex3Height.Content = "-"
         Lbl_Coltex3Width.Content = "-"
         Call DoReset()
-        Call TBProtect(TB_SHeight)
-        Call TBProtect(TB_SWidth)
+        Call RestrictText(TB_SHeight)
+        Call RestrictText(TB_SWidth)
 
     End Sub
     Private Sub Sld_Scale_ToolTipOpening(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_Scale.ToolTipOpening
-        SetTip(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
     ''' <summary>
     ''' The size limits for the two text boxes are kept in their Tag objects. Example: a 512 px
@@ -65,26 +65,26 @@ Partial Public Class Window_Brick
         If MainImage Is Nothing Then
 
             If TextureImage IsNot Nothing Then
-                MainWindow.TB_SHeight.Tag.PixelHeight = TextureImage.PixelHeight / Sld_Scale.Value
-                MainWindow.TB_SWidth.Tag.PixelHeight = TextureImage.PixelWidth / Sld_Scale.Value
+                MainWindow.TB_SHeight.Tag.MaxVal = TextureImage.PixelHeight / Sld_Scale.Value
+                MainWindow.TB_SWidth.Tag.MaxVal = TextureImage.PixelWidth / Sld_Scale.Value
             End If
 
         Else
 
             If TextureImage IsNot Nothing Then
-                MainWindow.TB_SHeight.Tag.PixelHeight = Math.Min(0.9 * MainImage.PixelHeight, TextureImage.PixelHeight) / Sld_Scale.Value
-                MainWindow.TB_SWidth.Tag.PixelHeight = Math.Min(0.9 * MainImage.PixelWidth, TextureImage.PixelWidth) / Sld_Scale.Value
+                MainWindow.TB_SHeight.Tag.MaxVal = Math.Min(0.9 * MainImage.PixelHeight, TextureImage.PixelHeight) / Sld_Scale.Value
+                MainWindow.TB_SWidth.Tag.MaxVal = Math.Min(0.9 * MainImage.PixelWidth, TextureImage.PixelWidth) / Sld_Scale.Value
             Else
                 ' A main image with no texture sets both limits to -1.
-                MainWindow.TB_SHeight.Tag.PixelHeight = -1
-                MainWindow.TB_SWidth.Tag.PixelHeight = -1
+                MainWindow.TB_SHeight.Tag.MaxVal = -1
+                MainWindow.TB_SWidth.Tag.MaxVal = -1
             End If
 
         End If
         ' This runs after the limits change so the current box values are checked against the new
         ' limits.
-        Call TBProtect(TB_SHeight)
-        Call TBProtect(TB_SWidth)
+        Call RestrictText(TB_SHeight)
+        Call RestrictText(TB_SWidth)
     End Sub
 
     ''' <summary>
@@ -94,7 +94,7 @@ Partial Public Class Window_Brick
     Private Sub SaveCurrentSetting(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_SaveTemplate.Click
 
         Dim added As Boolean = True
-        If WRITABLEBMP Is Nothing Then
+        If TargetBitmap Is Nothing Then
         Else
 
             If SelectedCell Is Nothing Then
@@ -115,7 +115,7 @@ Partial Public Class Window_Brick
                             Dim N_TMPL As New Class_Setting_2
                             Dim projectpath = DataFolder + "Projects\"
                             Dim writepath_DI As New DirectoryInfo(projectpath)
-                            Dim writepath_FI As New FileInfo(SETTINGSFILE)
+                            Dim writepath_FI As New FileInfo(file_2)
                             Dim P_string As String = ""
                             Dim P_List As New List(Of String)()
                             Dim ProjectSaveDia As New Window_Input_TextName()
@@ -130,13 +130,13 @@ Partial Public Class Window_Brick
                                 End If
                             Next
                             ProjectSaveDia.CB_Project.ItemsSource = P_List
-                            ProjectSaveDia.Project = CURR_PROJECT
+                            ProjectSaveDia.Project = ProjectAct
                             ProjectSaveDia.PictureName = "TEMPLATE_" & Format(Now, "dd-MM-yyyy_hh-mm-ss")
                             If ProjectSaveDia.ShowDialog = True Then
                                 'Save TEMPLATE With Project And Picturename. OK.
 
                                 'Check Project and Picturename
-                                CURR_PROJECT = ProjectSaveDia.Project
+                                ProjectAct = ProjectSaveDia.Project
                                 LastPictureName = ProjectSaveDia.PictureName
 
                                 'Setup Write PATH and FILE and CHECK PATHS
@@ -144,7 +144,7 @@ Partial Public Class Window_Brick
                                     writepath_DI.Create()
                                 End If
 
-                                writepath_FI = New FileInfo(projectpath & "\" & ProjectSaveDia.Project & "\" & ProjectSaveDia.PictureName & ".png")
+                                writepath_FI = New FileInfo(projectpath & "\" & ProjectSaveDia.Project & "\" & ProjectSaveDia.PictureName & ".bwp")
 
                                 If writepath_FI.Directory.Exists = False Then
                                     writepath_FI.Directory.Create()
@@ -180,7 +180,7 @@ Partial Public Class Window_Brick
 
                                 ' An empty string from WriteTempImage means there is no source
                                 ' image.
-                                Dim templ_tmp = WriteTempImage(WRITABLEBMP)
+                                Dim templ_tmp = WriteTempImage(TargetBitmap)
                                 If templ_tmp = "" Then
                                     MsgBox("Source file not present." & vbNewLine & "Save aborted.", MsgBoxStyle.Exclamation, "Saving Error")
                                 Else
@@ -195,7 +195,7 @@ Partial Public Class Window_Brick
                                             ' The settings file is written only after the PNG copy
                                             ' succeeds. Pic.Setting is assigned at that point too,
                                             ' so a failed copy leaves both unchanged.
-                                            SettingList.XMLSerialize(SETTINGSFILE)
+                                            SettingList.XMLSerialize(file_2)
                                             Lbl_TextureName.Content = N_TMPL.Name
                                             Pic.Setting = N_TMPL
 
@@ -220,7 +220,7 @@ Partial Public Class Window_Brick
     Private Sub LoadPictures(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_OpenTemplate.Click
         Dim N_TMPL As New Class_Setting_2
         Dim OTMPL As New Window_OpenPFile()
-        Dim rd As New FileInfo(SETTINGSFILE)
+        Dim rd As New FileInfo(file_2)
         If rd.Exists Then
             ' The list is reloaded from disk on each open. A missing file gives an empty list, so
             ' no settings match.
@@ -236,8 +236,8 @@ Partial Public Class Window_Brick
 
             For Each F As String In OTMPL.Files
 
-                ' F is relative to the Projects folder, e.g. "Walls\Red.png" gives project "Walls"
-                ' and file "Red.png".
+                ' F is relative to the Projects folder, e.g. "Walls\Red.bwp" gives project "Walls"
+                ' and file "Red.bwp".
                 Dim name = Split(F, "\")
                 rd = New FileInfo(DataFolder & "Projects\" & F)
 
@@ -253,7 +253,7 @@ Partial Public Class Window_Brick
                     Dim NPIC As New Picture(N_FILESTOLOAD, False)
 
                     For Each STMPL In SettingList
-                        ' Mid drops the last four characters (".png"), so "Red.png" matches the
+                        ' Mid drops the last four characters (".bwp"), so "Red.bwp" matches the
                         ' template named "Red". When no template matches, no settings are applied.
                         If STMPL.Project = name(0) And STMPL.Name = Mid(name(1), 1, name(1).Length - 4) Then
                             ApplyPicture(NPIC, STMPL)
@@ -266,7 +266,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ExportFile(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_Save.Click
-        If WRITABLEBMP Is Nothing Then
+        If TargetBitmap Is Nothing Then
         Else
 
             _saveDialog = New SaveFileDialog()
@@ -277,12 +277,12 @@ Partial Public Class Window_Brick
                 _saveDialog.FileName = LastExportPath
             Else
 
-                If CURRENTTEXFOLDER = "" Then
+                If _SavePath = "" Then
                     If Not DefaultDirectory = "" Then
                         _saveDialog.InitialDirectory = DefaultDirectory
                     End If
                 Else
-                    _saveDialog.InitialDirectory = CURRENTTEXFOLDER
+                    _saveDialog.InitialDirectory = _SavePath
                 End If
             End If
 
@@ -295,11 +295,11 @@ Partial Public Class Window_Brick
                 Splitter = Split(LastExportPath, "\")
                 If Splitter.Length > 0 Then
                     ReDim Preserve Splitter(Splitter.GetUpperBound(0) - 1)
-                    CURRENTTEXFOLDER = Join(Splitter, "\")
+                    _SavePath = Join(Splitter, "\")
                 End If
 
 
-                Dim SavePic As String = WriteTempImage(WRITABLEBMP)
+                Dim SavePic As String = WriteTempImage(TargetBitmap)
 
                 If SavePic = "" Then
                     MsgBox("Source file not present." & vbNewLine & "Save aborted.", MsgBoxStyle.Exclamation, "Saving Error")
@@ -327,7 +327,7 @@ Partial Public Class Window_Brick
     ''' The result is then placed on the clipboard under the "PNG" format name.
     ''' </summary>
     Private Sub CopyImageToClipboard(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_Clip.Click
-        If WRITABLEBMP Is Nothing Then
+        If TargetBitmap Is Nothing Then
         Else
 
             Dim destination As New MemoryStream
@@ -346,7 +346,7 @@ Partial Public Class Window_Brick
             saver = New FileStream(sf, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
 
             encoder.Interlace = System.Windows.Media.Imaging.PngInterlaceOption.Off
-            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(WRITABLEBMP))
+            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(TargetBitmap))
             encoder.Save(saver)
             encoder = Nothing
 
@@ -368,7 +368,7 @@ Partial Public Class Window_Brick
         End If
     End Sub
     Private Sub OnSliderToolTipOpening(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sldr_Bright.ToolTipOpening
-        SetTip(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
     Private Sub OnBrightnessChanged(ByVal o As Object, ByVal e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sldr_Bright.ValueChanged
 
@@ -380,7 +380,7 @@ Partial Public Class Window_Brick
         TextureBorder.Background = New SolidColorBrush(Color.FromArgb(255, CByte(Sldr_Bright.Value), CByte(Sldr_Bright.Value), CByte(Sldr_Bright.Value)))
     End Sub
     Private Sub OnSourceMouseWheel(ByVal e As Object, ByVal o As MouseWheelEventArgs) Handles TB_TW.MouseWheel
-        MW_DoEvent(e, o)
+        GeneralMouseWheel(e, o)
     End Sub
 End Class
 End Namespace

@@ -77,7 +77,7 @@ Partial Public Class Window_Brick
         If TB_SWidth.Text = "" Then Exit Sub
         If TB_OuterRad.Tag Is Nothing Then Exit Sub
         ' attempt to totalise the outside
-        TB_OuterRad.Text = Format(CInt(TB_InnerRad.Text) + CInt(TB_SWidth.Text), TB_OuterRad.Tag.FormatStyle)
+        TB_OuterRad.Text = Format(CInt(TB_InnerRad.Text) + CInt(TB_SWidth.Text), TB_OuterRad.Tag.Format)
     End Sub
 
     Private Sub RelayWheelToTextBox11(sender As Object, e As MouseWheelEventArgs) Handles TB_OuterRad.MouseWheel
@@ -228,10 +228,10 @@ Partial Public Class Window_Brick
 
     Private Sub RecalculateTotalHeight(sender As Object, e As TextChangedEventArgs) Handles TB_SHeight.TextChanged
         AppState.Calculate_General()
-        AppState.GeneralPreviewTextChanged(sender, AppState.HotkeyScope.InLimit)
+        AppState.RestrictText(sender)
         ' TextChanged may fire while the XAML is still loading, before TB_GH is assigned. Example:
         ' height 65 and gap 10 give 75.
-        If TB_GH Is Nothing = False Then AppState.UniversalValue = CDbl(TB_SHeight.Text) + CDbl(TB_GH.Text)
+        If TB_GH Is Nothing = False Then AppState.StoneStepHeight = CDbl(TB_SHeight.Text) + CDbl(TB_GH.Text)
     End Sub
 
     Private Sub ApplyStructureValues(sender As Object, e As TextChangedEventArgs) Handles TB_SWidth.TextChanged
@@ -241,11 +241,11 @@ Partial Public Class Window_Brick
         If AppState.MainWindow Is Nothing Then Exit Sub
         If CB_Structure.SelectedItem.Tag Is Nothing Then Exit Sub
 
-        AppState.GeneralPreviewTextChanged(sender, AppState.HotkeyScope.InLimit)
+        AppState.RestrictText(sender)
 
         ' Take the width less three vertical gaps, split it four ways, and add one gap back.
         ' Example: width 100 and gap 4 give (100 - 12) / 4 + 4 = 26.
-        If TB_GV Is Nothing = False Then AppState.SyncValue = (CDbl(TB_SWidth.Text) - 3 * CDbl(TB_GV.Text)) / 4 + CDbl(TB_GV.Text)
+        If TB_GV Is Nothing = False Then AppState.StoneStepWidth = (CDbl(TB_SWidth.Text) - 3 * CDbl(TB_GV.Text)) / 4 + CDbl(TB_GV.Text)
         AppState.Calculate_General()
         ' The outer radius is tied to the inner radius and width only for this structure type.
         If CB_Structure.SelectedItem.Tag.ToString = ConstructionType.CSTRUCT Then

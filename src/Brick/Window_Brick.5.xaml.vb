@@ -162,22 +162,22 @@ Partial Public Class Window_Brick
         ' PictureChanged is cleared at the end of this method, so clicking again without a new
         ' picture adds no duplicate entry.
         If AppState.PictureChanged = False Then Exit Sub
-        If AppState.CurrentBitmap Is Nothing Then Exit Sub
+        If AppState.TargetBitmap Is Nothing Then Exit Sub
 
-        Dim sphA As New Picture(AppState.CurrentBitmap)
+        Dim sphA As New Picture(AppState.TargetBitmap)
         sphA.Tex1 = AppState.Texture1
         sphA.Tex2 = AppState.Texture2
         sphA.Tex3 = AppState.Texture3
         sphA.Tex4 = AppState.Texture4
         sphA.TexSize = AppState.TextureSize
-        sphA.Scale = AppState.TextureScale
+        sphA.Scale = AppState._Scale
         If AppState.DefaultVariations IsNot Nothing Then
             ' The new list takes its own copy of the Double values. Later changes to
             ' AppState.DefaultVariations do not alter a picture already in the stack.
             sphA.RowHeights = New List(Of Double)
             sphA.RowHeights.AddRange(AppState.DefaultVariations)
         End If
-        sphA.Setting = AppState.GetCurrentSetting(Nothing)
+        sphA.Setting = AppState.FillSetting(Nothing)
 
         AppState.Pictures.Add(sphA)
         Lbl_TexCount.Content = AppState.Pictures.Count
@@ -228,9 +228,9 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub LoadBaseSetsOnChecked(sender As Object, e As RoutedEventArgs) Handles Chb_LoadBaseSets.Checked
-        ' Checked and Unchecked both reload the base set, but not while AppState.IsLoading is set.
+        ' Checked and Unchecked both reload the base set, but not while AppState.SettingLoading is set.
         ' That stops setting the box during loading from starting another load.
-        If AppState.IsLoading = True Then Exit Sub
+        If AppState.SettingLoading = True Then Exit Sub
         ' This guards against the event arriving before the field is assigned.
         If Chb_LoadBaseSets Is Nothing Then Exit Sub
         AppState.LoadBaseSet()
@@ -242,7 +242,7 @@ Partial Public Class Window_Brick
     ''' This handles Unchecked and does the same work as the Checked handler above.
     ''' </summary>
     Private Sub LoadBaseSetsOnCheck(sender As Object, e As RoutedEventArgs) Handles Chb_LoadBaseSets.Unchecked
-        If AppState.IsLoading = True Then Exit Sub
+        If AppState.SettingLoading = True Then Exit Sub
         If Chb_LoadBaseSets Is Nothing Then Exit Sub
         AppState.LoadBaseSet()
     End Sub
@@ -267,7 +267,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub ShowExportSettings(sender As Object, e As RoutedEventArgs) Handles Btn_ExportSetting.Click
-        If AppState.CurrentBitmap Is Nothing Then Exit Sub
+        If AppState.TargetBitmap Is Nothing Then Exit Sub
         If AppState.SelectedCell Is Nothing Then Exit Sub
         Dim sp As Image = AppState.SelectedCell.Child
         ' The Tag is used as the index into AppState.Pictures, matching the numbering that

@@ -8,7 +8,7 @@ Partial Public Class Window_Brick
     Inherits System.Windows.Window
 
     Private Sub RelayToolTipOne(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Btn_ImportSetting.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub SelectPictureByTag(ByVal e As Object, ByVal o As System.Windows.RoutedEventArgs) Handles Btn_OtSetting.Click
@@ -29,7 +29,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub RelayToolTipTwo(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Btn_OtSetting.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub ZoomImageOnWheel(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_GrooveTex.MouseWheel
@@ -62,9 +62,9 @@ Partial Public Class Window_Brick
         If SettingLoading Then Exit Sub
 
         If e.Parent Is Nothing Then Exit Sub
-        ' An empty or zero entry falls back to the value kept in Tag. Setting Text raises this
+        ' An empty or zero entry falls back to the Tag's MinVal. Setting Text raises this
         ' handler again with that value.
-        If Val(e.Text) = 0 Then e.Text = e.Tag.ToString
+        If Val(e.Text) = 0 Then e.Text = e.Tag.MinVal
 
         ' Both fields are needed for Calculate, so the handler stops while the other one is empty.
         If TB_Pitch.Text = "" Then Exit Sub
@@ -83,7 +83,7 @@ Partial Public Class Window_Brick
         If SettingLoading Then Exit Sub
 
         If e.Parent Is Nothing Then Exit Sub
-        If Val(e.Text) = 0 Then e.Text = e.Tag.ToString
+        If Val(e.Text) = 0 Then e.Text = e.Tag.MinVal
 
         If TB_Pitch.Text = "" Then Exit Sub
         ' For example, a pitch of 40 with a span of 60 raises the span to 80.
@@ -97,7 +97,7 @@ Partial Public Class Window_Brick
         If SettingLoading Then Exit Sub
 
         If e.Parent Is Nothing Then Exit Sub
-        If Val(e.Text) = 0 Then e.Text = e.Tag.ToString
+        If Val(e.Text) = 0 Then e.Text = e.Tag.MinVal
 
         If TB_Span.Text = "" Then Exit Sub
 
@@ -115,7 +115,7 @@ Partial Public Class Window_Brick
         If SettingLoading Then Exit Sub
 
         If e.Parent Is Nothing Then Exit Sub
-        If Val(e.Text) = 0 Then e.Text = e.Tag.ToString
+        If Val(e.Text) = 0 Then e.Text = e.Tag.MinVal
 
         If TB_Span.Text = "" Then Exit Sub
         ' For example, a span of 75 with a pitch of 50 sets the pitch to CInt(37.5) = 38.
@@ -161,7 +161,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub RelayToolTipThree(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Sld_TexScale.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub OnTextureZoomChanged(ByVal o As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles Sld_TexScale.ValueChanged
@@ -171,10 +171,10 @@ Partial Public Class Window_Brick
         ' The slider is in percent, so a value of 150 gives a factor of 1.5.
         _TexScale = o.Value / 100
 
-        If Not _TargetTex Is Nothing Then
+        If Not TargetBitmap Is Nothing Then
 
-            Img_TargTex.Width = CInt(_TargetTex.PixelWidth * _TexScale)
-            Img_TargTex.Height = CInt(_TargetTex.PixelHeight * _TexScale)
+            Img_TargTex.Width = CInt(TargetBitmap.PixelWidth * _TexScale)
+            Img_TargTex.Height = CInt(TargetBitmap.PixelHeight * _TexScale)
 
             If _Scale <> 0 Then
                 ' The shown scale combines the texture zoom with _Scale. For example, _TexScale
@@ -190,7 +190,7 @@ Partial Public Class Window_Brick
             ' Above a combined factor of 5 the measuring mark is hidden instead of being scaled
             ' further.
             If _Scale * _TexScale > 5 Then
-                Img_Meas.Visibility = Windows.Visibility.Hidden
+                Img_Meas.Visibility = System.Windows.Visibility.Hidden
             Else
                 Img_Meas.Visibility = Img_Ref.Visibility
                 Img_Meas.Height = 110 * _Scale * _TexScale
@@ -207,23 +207,23 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub RelayToolTipFour(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles ChB_VariateContour.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub RelayToolTipFive(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles CB_Closure.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub RelayToolTipSix(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles RB_Span.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub t406SHDrko(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles RB_Radius.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub RelayToolTipEight(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Sld_CVGrade.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub OnImageMouseButton(ByVal e As Object, ByVal o As System.Windows.Input.MouseButtonEventArgs) Handles Sld_StackCount.PreviewMouseUp
@@ -231,7 +231,7 @@ Partial Public Class Window_Brick
     End Sub
 
     Private Sub RelayToolTipNine(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Sld_StackCount.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     ''' <summary>
@@ -276,11 +276,11 @@ Partial Public Class Window_Brick
 #Region "DETAIL NAVIGATION"
 
     Private Sub RelayToolTipTen(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Btn_OpenTemplate.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub RelayToolTipEleven(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles Btn_SaveTemplate.ToolTipOpening
-        ShowToolTip(e, o)
+        AppState.OnToolTipOpening(e, o)
     End Sub
 
 #End Region

@@ -32,7 +32,7 @@ Partial Public Class Window_Brick
     ''' Every tooltip handler here passes its sender to the same shared routine.
     ''' </summary>
     Private Sub ForwardToolTipOpened(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_ShowRef.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub HideReferenceImages(ByVal e As Object, ByVal o As RoutedEventArgs) Handles ChB_ShowRef.Unchecked
@@ -66,13 +66,13 @@ Partial Public Class Window_Brick
 #Region " FATHER Variance "
 
     Private Sub ForwardToolTipShown(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_Variance.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub OnVarianceSliderChanged(ByVal o As Object, ByVal e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sld_Variance.ValueChanged
         ' Inverts the slider percentage into a fraction. A slider value of 25 gives 0.75, 0 gives
         ' 1 and 100 gives 0.
-        Helpers.AppState.Handler_SelVar = 1 - (Sld_Variance.Value / 100)
+        Helpers.AppState.Irregularity = 1 - (Sld_Variance.Value / 100)
     End Sub
 
 #End Region
@@ -83,27 +83,27 @@ Partial Public Class Window_Brick
 
     Private Sub OnTextBoxMouseWheel2(ByVal e As Object, ByVal o As MouseWheelEventArgs) Handles TB_2CRCnt.MouseWheel
         ' The cast assumes the sender is a TextBox, which holds for TB_2CRCnt.
-        Helpers.AppState.ChangeNUDValue(CType(e, TextBox), o)
+        Helpers.AppState.GeneralMouseWheel(CType(e, TextBox), o)
     End Sub
 
     Private Sub OnTextBoxKeyDown(ByVal e As Object, ByVal o As KeyEventArgs) Handles TB_2CRCnt.PreviewKeyDown
-        ' PreviewKeyDown runs before the text box handles the key. A True result from CheckKey
+        ' PreviewKeyDown runs before the text box handles the key. A True result from GeneralPreviewKeyDown
         ' marks the key handled, so the text box never receives it.
-        o.Handled = Helpers.AppState.CheckKey(e, Helpers.AppState.HotkeyScope.VALUE, o.Key.ToString)
+        o.Handled = Helpers.AppState.GeneralPreviewKeyDown(e, Helpers.AppState.HotkeyScope.VALUE, o.Key.ToString)
     End Sub
 
     Private Sub OnTextBoxTextChanged(ByVal e As Object, ByVal o As TextChangedEventArgs) Handles TB_2CRCnt.TextChanged
-        Helpers.AppState.ChangeTextToIntger(CType(e, TextBox), ResourceStrings.StringTable.lngTR(11660))
+        Helpers.AppState.RestrictText(CType(e, TextBox), ResourceStrings.StringTable.GetString(11660))
     End Sub
 
     Private Sub ForwardToolTipHover(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles TB_2CRCnt.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
 #End Region
 
     Private Sub ForwardToolTipPreview(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles SP_RCnt.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
 #End Region
@@ -111,21 +111,21 @@ Partial Public Class Window_Brick
 #Region " Edges "
 
     Private Sub cTS6Oenbs4(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_EdgeRandom.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub ForwardToolTipLoaded(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_HeightRandom.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
     Private Sub ForwardToolTipClosed(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_ERandom.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
 #Region " Edges Height Random "
 
     Private Sub ForwardToolTipChanged(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_HRandom.ToolTipOpening
-        Helpers.AppState.ShowKeyDescription(e, o)
+        Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
 #End Region

@@ -8,7 +8,7 @@ Public Class Window_Info
     Private Sub Window_Info_Closed(sender As Object, e As EventArgs) Handles Me.Closed
 
         ' Drops the shared reference once the window has closed.
-        AppState.W_Info = Nothing
+        AppState.InfoWindow = Nothing
 
     End Sub
 

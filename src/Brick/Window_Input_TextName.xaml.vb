@@ -96,7 +96,7 @@ Partial Public Class Window_Input_TextName
             End If
         End If
         ' Obtenir le chemin du projet
-        Dim directory As New DirectoryInfo(AppState.DataFolder & "\Picture" & "\" & CB_Project.SelectedItem)
+        Dim directory As New DirectoryInfo(AppState.DataFolder & "\Projects" & "\" & CB_Project.SelectedItem)
         ' Vérifier l'existence du répertoire
         If directory.Exists Then
             ' Ajouter les noms des images a la liste
@@ -116,7 +116,7 @@ Partial Public Class Window_Input_TextName
     End Sub
 
     Private Sub CB_Project_ToolTipOpening(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles CB_Project.ToolTipOpening
-        AppState.SetToolTip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub CB_Name_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles CB_Name.LostFocus
@@ -126,7 +126,7 @@ Partial Public Class Window_Input_TextName
     End Sub
 
     Private Sub CB_Name_ToolTipOpening(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles CB_Name.ToolTipOpening
-        AppState.SetToolTip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 End Class
 End Namespace

@@ -102,7 +102,7 @@ Public Class Window_OpenPFile
 
                 'Aktuálny projekt
                 Try
-                    If InStr(AppState.ProjectAct, p.Project) > 0 Then
+                    If AppState.ProjectAct = p.Project Then
                         Sel2 = ti
                         ProjectAddFiles(ti.Header, ti)
                         ti.IsExpanded = True
@@ -189,6 +189,7 @@ Public Class Window_OpenPFile
             Exit Sub
         End If
 
+        IO.Directory.CreateDirectory(tmp)
         fi.CopyTo(tmpthumb, True)
         Dim ppic As New Picture(tmpthumb, False)
         ' Images smaller than the border's inner area, minus 1 px of border on each side, are

@@ -82,6 +82,10 @@ Public Class Window_SettingExport
 
     Private Sub BtnOK_Click(sender As Object, e As RoutedEventArgs) Handles Btn_OK.Click
         Dim MyZip As New ZipFile
+        ' UTF-8 keeps the comment's accented letters (the default code page has no č or ř); the
+        ' import reads it back the same way.
+        MyZip.AlternateEncoding = System.Text.Encoding.UTF8
+        MyZip.AlternateEncodingUsage = ZipOption.AsNecessary
         Dim Picture_Setting As Class_Setting_2 = Picture.Setting
         Dim Setting As New Class_Settings_2
         Dim MyDirInfo As New IO.DirectoryInfo(AppState.DataFolder + "\Export")
@@ -107,7 +111,7 @@ Public Class Window_SettingExport
         End If
         ' Add the texture if exist and checked
         If ChB_Textur.IsChecked Then
-            Dim Path As String = Picture.path
+            Dim Path As String = If(Picture.Save_Picture(), AppState.DataFolder & Picture.PictureSourcePath, "")
             ' An empty path or a missing file is skipped without any message, so the archive can
             ' end up with fewer entries than were ticked.
             If Not Path = "" Then
@@ -121,8 +125,9 @@ Public Class Window_SettingExport
             If Not Path = "" Then
                 Dim Attachment As New FileInfo(Path)
                 ' The texture goes at the archive root, but this entry goes under the folder name
-                ' returned by AppState.RemExt.
-                If Attachment.Exists Then MyZip.AddFile(Path, AppState.RemExt(Path, True))
+                ' returned by AppState.RemExt. UpdateFile takes a texture used in two slots once,
+                ' where AddFile would throw on the second.
+                If Attachment.Exists Then MyZip.UpdateFile(Path, AppState.RemExt(Path, True))
             End If
         End If
         ' Add the Structure1 texture if exist and checked
@@ -130,7 +135,7 @@ Public Class Window_SettingExport
             Dim Path As String = Picture_Setting.StructureTexturePath
             If Not Path = "" Then
                 Dim Attachment As New FileInfo(Path)
-                If Attachment.Exists Then MyZip.AddFile(Path, AppState.RemExt(Path, True))
+                If Attachment.Exists Then MyZip.UpdateFile(Path, AppState.RemExt(Path, True))
             End If
         End If
         ' Add the Structure2 texture if exist and checked
@@ -138,7 +143,7 @@ Public Class Window_SettingExport
             Dim Path As String = Picture_Setting.StructureTexturePath2
             If Not Path = "" Then
                 Dim Attachment As New FileInfo(Path)
-                If Attachment.Exists Then MyZip.AddFile(Path, AppState.RemExt(Path, True))
+                If Attachment.Exists Then MyZip.UpdateFile(Path, AppState.RemExt(Path, True))
             End If
         End If
         ' Add the Structure3 texture if exist and checked
@@ -148,7 +153,7 @@ Public Class Window_SettingExport
             ' treated as a file path.
             If Not Path = "Embossed" And Not Path = "" Then
                 Dim Attachment As New FileInfo(Path)
-                If Attachment.Exists Then MyZip.AddFile(Path, AppState.RemExt(Path, True))
+                If Attachment.Exists Then MyZip.UpdateFile(Path, AppState.RemExt(Path, True))
             End If
         End If
 
@@ -170,19 +175,19 @@ Public Class Window_SettingExport
     End Sub
 
     Private Sub TB_Name_PreviewKeyDown(ByVal sender As Object, ByVal e As Input.KeyEventArgs) Handles TB_Name.PreviewKeyDown
-        AppState.TextBox_PreviewKeyDown(sender, e)
+        e.Handled = AppState.GeneralPreviewKeyDown(sender, AppState.HotkeyScope.InLimit, e.Key.ToString)
     End Sub
 
     Private Sub TB_Name_PreviewKeyUp(ByVal sender As Object, ByVal e As Input.KeyEventArgs) Handles TB_Name.PreviewKeyUp
-        AppState.TextBox_PreviewKeyUp(e)
+        AppState.GeneralPreviewKeyUp(sender, e.Key.ToString)
     End Sub
 
     Private Sub TB_Name_ToolTipOpening(ByVal sender As Object, ByVal e As ToolTipEventArgs) Handles TB_Name.ToolTipOpening
-        AppState.Control_ToolTipOpening(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub TB_Comment_ToolTipOpening(ByVal sender As Object, ByVal e As ToolTipEventArgs) Handles TB_Comment.ToolTipOpening
-        AppState.Control_ToolTipOpening(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     ' ">>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>"

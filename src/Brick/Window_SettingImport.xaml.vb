@@ -82,6 +82,104 @@ Partial Public Class Window_SettingImport
     End Sub
 
     ''' <summary>
+    ''' Klepnuti na tlacitko OK (joined in the constructor). The selected archive, unpacked by
+    ''' Select_Item, gives its setting, named by the comment's source part, with its textures
+    ''' pointed at the unpacked copies. With Chb_Source it only goes into the window; otherwise
+    ''' into the presets file as a base preset or a preset, or into the project of CB_Project with
+    ''' the archive's picture as the template image. Chb_DelFile deletes the archive afterwards.
+    ''' </summary>
+    Private Sub OK_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+
+        If Me.LB_Name.SelectedItem Is Nothing Then Exit Sub
+
+        Dim nfi As FileInfo = CType(Me.LB_Name.SelectedItem.Tag, FileInfo)
+        Dim tmpArchivDir As New DirectoryInfo(AppState.DataFolder & sys_Info_ArchivFolder & Sys_Info_Separator & Mid(nfi.Name, 1, nfi.Name.Length - nfi.Extension.Length))
+        Dim fins_cfg As FileInfo() = tmpArchivDir.GetFiles("*" & sys_Info_FileExtension_Cfg)
+        Dim fins_pic As FileInfo() = tmpArchivDir.GetFiles("*" & sys_Info_FileExtension_Obrazek)
+
+        If fins_cfg.Length = 0 Then
+
+            MsgBox("Archiv " & nfi.Name & " neobsahuje nastavení.", MsgBoxStyle.Exclamation, "UPOZORNĚNÍ")
+            Exit Sub
+
+        End If
+
+        Dim Setting As Class_Setting_2 = Class_Settings_2.XMLDeserialize(fins_cfg(0).FullName)(0)
+        AppState.SetArchivTextures(Setting, tmpArchivDir.FullName)
+        If Me.sys_SettingParts(0) <> "" Then Setting.Name = Me.sys_SettingParts(0)
+        If Setting.Name = "" Then Setting.Name = tmpArchivDir.Name
+
+        If Me.Chb_Source.IsChecked = True Then
+
+            ' As a stacked picture's setting loads: the values and the textures.
+            AppState.LoadSetting(Setting, True)
+
+        ElseIf Me.RB_Project.IsChecked = True Then
+
+            Setting.Project = Me.CB_Project.Text
+            Setting.IsBaseSetting = False
+            If Not Me.Put_Setting(AppState.SettingList, Setting) Then Exit Sub
+
+            ' The template image is PNG data in DataFolder\Projects\<Project>\<Name>.bwp.
+            If fins_pic.Length > 0 Then
+
+                Dim Target As New FileInfo(AppState.DataFolder & "Projects\" & Setting.Project & "\" & Setting.Name & ".bwp")
+                Dim Enc As New Imaging.PngBitmapEncoder()
+                Target.Directory.Create()
+                Enc.Frames.Add(Imaging.BitmapFrame.Create(New Uri(fins_pic(0).FullName), Imaging.BitmapCreateOptions.None, Imaging.BitmapCacheOption.OnLoad))
+                Using fs As New FileStream(Target.FullName, FileMode.Create)
+                    Enc.Save(fs)
+                End Using
+
+            End If
+
+            AppState.SettingList.XMLSerialize(AppState.file_2)
+
+        Else
+
+            ' A preset belongs to no project.
+            Dim Presets As Class_Settings_2 = If(Me.FileInfo_CFGFile.Exists, Class_Settings_2.XMLDeserialize(Me.FileInfo_CFGFile.FullName), New Class_Settings_2())
+            Setting.Project = Nothing
+            Setting.IsBaseSetting = (Me.RB_BaseSetting.IsChecked = True)
+            If Not Me.Put_Setting(Presets, Setting) Then Exit Sub
+            Presets.XMLSerialize(Me.FileInfo_CFGFile.FullName)
+            AppState.LoadBaseSet()
+
+        End If
+
+        If Me.Chb_DelFile.IsChecked = True Then nfi.Delete()
+
+        Me.DialogResult = True
+
+    End Sub
+
+    ''' <summary>
+    ''' Adds the setting to the list. One of the same name and project is replaced only with
+    ''' Chb_Overwrite; without it nothing changes and the result is False.
+    ''' </summary>
+    Private Function Put_Setting(ByVal List As Class_Settings_2, ByVal Setting As Class_Setting_2) As Boolean
+
+        Dim Old As Class_Setting_2 = List.Find(Function(s) s.Name = Setting.Name And s.Project = Setting.Project)
+
+        If Old IsNot Nothing Then
+
+            If Me.Chb_Overwrite.IsChecked <> True Then
+
+                MsgBox("Nastavení " & Setting.Name & " již existuje.", MsgBoxStyle.Exclamation, "UPOZORNĚNÍ")
+                Return False
+
+            End If
+
+            List.Remove(Old)
+
+        End If
+
+        List.Add(Setting)
+        Return True
+
+    End Function
+
+    ''' <summary>
     ''' Runs on every close, including Terminate and the title-bar button.
     ''' </summary>
     Private Sub Me_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
@@ -94,9 +192,9 @@ Partial Public Class Window_SettingImport
 
         Me.Cursor = Cursors.Wait
 
-        ' The call goes through AppState.SettingImportWindow, not Me. An empty ipath means that
+        ' The call goes through AppState.SetImport, not Me. An empty ipath means that
         ' instance's sys_InitialPath.
-        AppState.SettingImportWindow.Select_InitialPath("", Nothing)
+        AppState.SetImport.Select_InitialPath("", Nothing)
 
         Me.Cursor = Cursors.Arrow
         If Me.TV_Dir.SelectedItem IsNot Nothing Then
@@ -244,7 +342,7 @@ Partial Public Class Window_SettingImport
     ''' </summary>
     Private Sys_ArchivPath As String = AppState.DataFolder & sys_Info_ArchivFolder
     Private DirInfo_Archiv As DirectoryInfo = New System.IO.DirectoryInfo(Me.Sys_ArchivPath)
-    Private FileInfo_CFGFile As FileInfo = New System.IO.FileInfo(AppState.CFG_Path)
+    Private FileInfo_CFGFile As FileInfo = New System.IO.FileInfo(AppState.PresetFile)
 
     Private sys_ProjectComb_Itemlist1 As String
     Private sys_Projects As List(Of String)
@@ -603,6 +701,50 @@ Partial Public Class Window_SettingImport
 
     End Sub
 
+    ''' <summary>
+    ''' (Sub) Vyplni LB_Name archivy (*.zip) vybrane slozky: each item a StackPanel of the check box
+    ''' that Btn_Delete reads and the file name, its Tag the FileInfo.
+    ''' </summary>
+    Private Sub Set_ItemSetts()
+
+        Dim fins As FileInfo()
+
+        Me.LB_Name.Items.Clear()
+
+        Try
+
+            fins = New DirectoryInfo(Me.sys_SelectedPath_UNCPath & Sys_Info_Separator).GetFiles("*.zip")
+
+        Catch ex As Exception
+
+            ' A folder that cannot be read lists nothing.
+            Exit Sub
+
+        End Try
+
+        For Each nfi In fins
+
+            Dim lbi As New ListBoxItem
+            Dim sp As New StackPanel
+            Dim chb As New CheckBox
+            Dim tb As New TextBlock
+
+            sp.Orientation = Orientation.Horizontal
+            chb.VerticalAlignment = VerticalAlignment.Center
+            AddHandler chb.Click, AddressOf Sel_List
+            tb.Text = nfi.Name
+            tb.Margin = New Thickness(4, 0, 0, 0)
+            sp.Children.Add(chb)
+            sp.Children.Add(tb)
+            lbi.Content = sp
+            lbi.Tag = nfi
+
+            Me.LB_Name.Items.Add(lbi)
+
+        Next
+
+    End Sub
+
     Private Sub Sel_List(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
         Try
@@ -668,7 +810,7 @@ Partial Public Class Window_SettingImport
             Me.Cursor = Cursors.Wait
 
             'Vytahnout veskere objekty do slozky..
-            Me.Zip_File = New ZipFile(nfi.FullName)
+            Me.Zip_File = ZipFile.Read(nfi.FullName, New ReadOptions With {.Encoding = System.Text.Encoding.UTF8})
 
             For Each ze As ZipEntry In Me.Zip_File
 
@@ -685,11 +827,13 @@ Partial Public Class Window_SettingImport
             Next
 
             ''načtení obsahu cesty.
-            dsts = Split(Me.Zip_File.Comment, sys_Info_Separator_Arch)
+            dsts = Split(Me.Zip_File.Comment, sys_Info_Separator_Arch, 2)
+            Me.sys_SettingParts = dsts
 
             Try
-                ' The archive comment holds the source at index 0 and the note at index 1. A
-                ' comment without the separator has no index 1 and shows as empty.
+                ' The archive comment holds the source at index 0 and the note at index 1, whole
+                ' with its own line breaks. A comment without the separator has no index 1 and
+                ' shows as empty.
                 Me.TBl_Comment.Text = dsts(1) 'přidání poznámky
             Catch ex As Exception
                 Me.TBl_Comment.Text = ""
@@ -823,31 +967,31 @@ Partial Public Class Window_SettingImport
 #Region "TOOLTIP"
 
     Private Sub Tooltip_Source(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Chb_Source.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub Tooltip_Project(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_Project.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub Tooltip_ProjectList(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles CB_Project.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub Tooltip_DelFile(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Chb_DelFile.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub New_ToolTip(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Chb_Overwrite.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub Tooltip_BaseSetting(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_BaseSetting.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
     Private Sub Tooltip_ContextButt(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_Setting.ToolTipOpening
-        AppState.Controls_Tooltip(sender, e)
+        AppState.OnToolTipOpening(sender, e)
     End Sub
 
 #End Region
@@ -1042,7 +1186,7 @@ Partial Public Class Window_SettingImport
 
     Private Sub Dividing(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles CB_Project.LostFocus
 
-        sender.DividerAttr = AppState.Project_SplitEvent(CStr(sender.TemplateB))
+        sender.Text = AppState.Formate(CStr(sender.Text))
 
     End Sub
 

@@ -69,7 +69,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
 
         ' The canvas height is two rows of brickHeight plus a 4 px gap. The width is the wider of
         ' the two rows.
-        RenderTarget = New RenderTargetBitmap(Max(outerWidth, innerWidth), brickHeight * 2 + 4, 96, 96, PixelFormats.Pbgra32)
+        RenderBuffer = New RenderTargetBitmap(Max(outerWidth, innerWidth), brickHeight * 2 + 4, 96, 96, PixelFormats.Pbgra32)
 
         MainWindow.Img_TargTex.Height = brickHeight * 2 + 1
         MainWindow.Img_TargTex.Width = Max(outerWidth, innerWidth)
@@ -427,13 +427,13 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
 
         ' The drawing context must be closed before Render, or the visual has no content to draw.
         dc.Close()
-        RenderTarget.Render(visual)
+        RenderBuffer.Render(visual)
 
         ' The stride is width * 4 bytes for 32 bits per pixel. VB sizes an array by its upper
         ' index, so the buffer is one byte longer than the pixel data. For example, 332 x 84 needs
         ' 111552 bytes.
         pixels = New Byte(Max(outerWidth, innerWidth) * (brickHeight * 2 + 4) * 4) {}
-        RenderTarget.CopyPixels(pixels, Max(outerWidth, innerWidth) * 4, 0)
+        RenderBuffer.CopyPixels(pixels, Max(outerWidth, innerWidth) * 4, 0)
         TargetBitmap.WritePixels(New Int32Rect(0, 0, Max(outerWidth, innerWidth), brickHeight * 2 + 4), pixels, Max(outerWidth, innerWidth) * 4, 0)
     End Function
 

@@ -4,8 +4,8 @@ Imports Brick
 Namespace App.ImageProcessing
 Partial Module BrickWallRenderer
 
-    Private _rngSecondary As Random
-    Private _amountRandom As Random
+    Private _rngSecondary As New Random
+    Private _amountRandom As New Random
 
 #Region " #contour pen from contour item "
     Public Function CreateContourPen(ByVal angle As Double, ByVal lightAngle As Short, ByVal thickness As Double, Optional ByVal limitAlpha As Boolean = False, Optional ByVal forceLight As Boolean = False, Optional ByVal forceShadow As Boolean = False, Optional ByVal varyShadow As Boolean = False) As Class_ContourPen

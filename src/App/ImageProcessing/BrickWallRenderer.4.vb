@@ -103,31 +103,31 @@ Partial Module BrickWallRenderer
     ' infinity, which also counts as above 3.
     Dim Ratio As Double = Math.Min(BrickWidth, CDbl(BrickHeight)) / EdgeSize
 
-    If Ratio > 3 And Not (AppState.StructureRuns.Closure = Class_StructureRuns.WallClosure.MatchingEdge) And
-       Not (AppState.StructureRuns.Closure = Class_StructureRuns.WallClosure.TileAble) And
-       Not (AppState.StructureRuns.Closure = Class_StructureRuns.WallClosure.Cut) Then
+    If Ratio > 3 And Not (AppState.Runs.Closure = Class_StructureRuns.WallClosure.MatchingEdge) And
+       Not (AppState.Runs.Closure = Class_StructureRuns.WallClosure.TileAble) And
+       Not (AppState.Runs.Closure = Class_StructureRuns.WallClosure.Cut) Then
       DrawL = False
       DrawR = False
     End If
 
     ' A checked corner gets an edge only on a side not flagged by DrawL or DrawR, or on a
     ' single-run brick of exactly SingleWidth. An unset IsChecked counts as unchecked.
-    If AppState.MainWindow.ChB_EdgeTL.IsChecked And (Not DrawL Or (SingleRun And BrickWidth = AppState.StructureRuns.SingleWidth)) Then
+    If AppState.MainWindow.ChB_EdgeTL.IsChecked And (Not DrawL Or (SingleRun And BrickWidth = AppState.Runs.SingleWidth)) Then
       EdgeTL = EdgeSize
       EdgeOnTL = True
     End If
 
-    If AppState.MainWindow.ChB_EdgeTR.IsChecked And (Not DrawR Or (SingleRun And BrickWidth = AppState.StructureRuns.SingleWidth)) Then
+    If AppState.MainWindow.ChB_EdgeTR.IsChecked And (Not DrawR Or (SingleRun And BrickWidth = AppState.Runs.SingleWidth)) Then
       EdgeTR = EdgeSize
       EdgeOnTR = True
     End If
 
-    If AppState.MainWindow.ChB_EdgeBL.IsChecked And (Not DrawL Or (SingleRun And BrickWidth = AppState.StructureRuns.SingleWidth)) Then
+    If AppState.MainWindow.ChB_EdgeBL.IsChecked And (Not DrawL Or (SingleRun And BrickWidth = AppState.Runs.SingleWidth)) Then
       EdgeBL = EdgeSize
       EdgeOnBL = True
     End If
 
-    If AppState.MainWindow.ChB_EdgeBR.IsChecked And (Not DrawR Or (SingleRun And BrickWidth = AppState.StructureRuns.SingleWidth)) Then
+    If AppState.MainWindow.ChB_EdgeBR.IsChecked And (Not DrawR Or (SingleRun And BrickWidth = AppState.Runs.SingleWidth)) Then
       EdgeBR = EdgeSize
       EdgeOnBR = True
     End If
@@ -135,9 +135,9 @@ Partial Module BrickWallRenderer
     ' Widens the brick 3 units to the right for these closures when DrawR is set. This comes after
     ' the corner checks, so the SingleWidth comparisons and Ratio above still use the original
     ' width.
-    If (AppState.StructureRuns.Closure = Class_StructureRuns.WallClosure.MatchingEdge Or
-        AppState.StructureRuns.Closure = Class_StructureRuns.WallClosure.TileAble Or
-        AppState.StructureRuns.Closure = Class_StructureRuns.WallClosure.Cut) And DrawR Then
+    If (AppState.Runs.Closure = Class_StructureRuns.WallClosure.MatchingEdge Or
+        AppState.Runs.Closure = Class_StructureRuns.WallClosure.TileAble Or
+        AppState.Runs.Closure = Class_StructureRuns.WallClosure.Cut) And DrawR Then
       BrickWidth = BrickWidth + 3
     End If
 

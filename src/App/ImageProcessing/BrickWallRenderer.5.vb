@@ -4,10 +4,7 @@ Imports Helpers
 Namespace App.ImageProcessing
 Partial Friend Module BrickWallRenderer
 
-    ''' <summary>
-    ''' Not assigned in this method. It must be set before any random branch runs.
-    ''' </summary>
-    Private _random As Random
+    Private _random As New Random
     Private _forceCount As Short
 
     ''' <summary>

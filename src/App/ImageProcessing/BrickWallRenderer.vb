@@ -9,7 +9,7 @@ Namespace App.ImageProcessing
 Partial Module BrickWallRenderer
 
     ''' <summary>
-    ''' Renders either stone rows (any definition except "HourBrick") or an arch ("HourBrick") into
+    ''' Renders either stone rows (any definition except "Arc") or an arch ("Arc") into
     ''' AppState.TargetBitmap, using AppState.RenderBuffer as scratch for every tile. Every path
     ''' returns False, including the early exits after a message box, so the outcome is read from
     ''' the target bitmap, not the return value. brickHeight is ByVal, so when auto height enlarges
@@ -87,10 +87,10 @@ Partial Module BrickWallRenderer
         Dim shadowBrush As New LinearGradientBrush(Color.FromArgb(CByte(1.1 * shadowAlpha), 10, 10, 10), Color.FromArgb(0, 10, 10, 10), 90.0)
         ' The alphas are written into the shared AppState colours, so they stay in effect for
         ' later drawing after this call returns.
-        AppState.HighlightColor.A = highlightAlpha
-        AppState.ShadowColor.A = shadowAlpha
+        AppState.DefaultContouSolidColorLight.A = highlightAlpha
+        AppState.DefaultContouSolidColorShadow.A = shadowAlpha
 
-        If definition.Name <> "HourBrick" Then
+        If definition.Name <> "Arc" Then
 
             ' Row walls always use a fixed light angle of 45; the arch passes its own angle per
             ' stone instead.
@@ -1041,7 +1041,7 @@ Partial Module BrickWallRenderer
                     ' Arches up to 180° are cut down to the rectangle SizeCalculator returns, and
                     ' the target is replaced by a new bitmap of that size.
                     If arcAngle <= 180 Then
-                        trimRect = AppState.SizeCalculator.CalculateSize(CShort(wallWidth), CShort(wallHeight), CShort(outerEdge - innerRadius), AppState.MainWindow.Sld_Scale.Value, -1, 0, 270, CShort(arcAngle))
+                        trimRect = AppState._Loom.CalculateSize(CShort(wallWidth), CShort(wallHeight), CShort(outerEdge - innerRadius), AppState.MainWindow.Sld_Scale.Value, -1, 0, 270, CShort(arcAngle))
 
                         visual = New DrawingVisual
                         cropCtx = visual.RenderOpen()
@@ -1054,8 +1054,8 @@ Partial Module BrickWallRenderer
                         AppState.TargetBitmap = New WriteableBitmap(trimRect.Width, trimRect.Height, 96, 96, PixelFormats.Bgra32, Nothing)
                         ' The displayed image is resized by the zoom factor and pointed at the new
                         ' bitmap, since the old one is no longer the target.
-                        AppState.MainWindow.Img_TargTex.Height = trimRect.Height * AppState.ZoomFactor
-                        AppState.MainWindow.Img_TargTex.Width = trimRect.Width * AppState.ZoomFactor
+                        AppState.MainWindow.Img_TargTex.Height = trimRect.Height * AppState._TexScale
+                        AppState.MainWindow.Img_TargTex.Width = trimRect.Width * AppState._TexScale
                         AppState.MainWindow.Img_TargTex.Source = AppState.TargetBitmap
 
                         cropCtx.DrawRectangle(backgroundBrush, Nothing, New Rect(0, 0, trimRect.Width, trimRect.Height))
@@ -1425,7 +1425,7 @@ Partial Module BrickWallRenderer
                     keyOffset = Math.Sqrt(((midRadius - targetRadius - brickWidth / 2) * Math.Tan((90 - arcAngle) * Math.PI / 180)) ^ 2 + (midRadius - targetRadius - brickWidth / 2) ^ 2)
                     keystonePoints.Add(New Point(foundationPoints.Item(7).X, foundationPoints.Item(7).Y - keyOffset))
 
-                    If AppState.KeystoneImage Is Nothing Then
+                    If AppState.Texture3Source Is Nothing Then
                         ' The crop is the keystone's bounding box: width from point 1 to point 3,
                         ' height from point 2 down to point 0. The source image must be at least
                         ' that size, or Random.Next gets a negative bound and throws.
@@ -1434,10 +1434,10 @@ Partial Module BrickWallRenderer
                                                  CInt(keystonePoints.Item(3).X - keystonePoints.Item(1).X), CInt(keystonePoints.Item(0).Y - keystonePoints.Item(2).Y))
                         stoneBrush = New ImageBrush(New CroppedBitmap(AppState.TextureImage, cropRect))
                     Else
-                        cropRect = New Int32Rect(cropRandom.Next(CInt(AppState.KeystoneImage.PixelWidth - (keystonePoints.Item(3).X - keystonePoints.Item(1).X))), _
-                                                 cropRandom.Next(CInt(AppState.KeystoneImage.PixelHeight - (keystonePoints.Item(0).Y - keystonePoints.Item(2).Y))), _
+                        cropRect = New Int32Rect(cropRandom.Next(CInt(AppState.Texture3Source.PixelWidth - (keystonePoints.Item(3).X - keystonePoints.Item(1).X))), _
+                                                 cropRandom.Next(CInt(AppState.Texture3Source.PixelHeight - (keystonePoints.Item(0).Y - keystonePoints.Item(2).Y))), _
                                                  CInt(keystonePoints.Item(3).X - keystonePoints.Item(1).X), CInt(keystonePoints.Item(0).Y - keystonePoints.Item(2).Y))
-                        stoneBrush = New ImageBrush(New CroppedBitmap(AppState.KeystoneImage, cropRect))
+                        stoneBrush = New ImageBrush(New CroppedBitmap(AppState.Texture3Source, cropRect))
                     End If
 
                     visual = New DrawingVisual
