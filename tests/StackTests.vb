@@ -1,12 +1,12 @@
 Imports System.IO
 Imports System.Linq
 Imports Brick
-Imports Helpers
 Imports Xunit
 
 ''' <summary>
 ''' The templates file (Class_Settings_2 with projects and names) as SaveCurrentSetting and
-''' Window_OpenPFile use it, and the name rules of the template dialogs.
+''' Window_OpenPFile use it. The stack and the name rules live in AppState, which needs WPF at
+''' run time (its WPF-typed fields), so they are not tested here.
 ''' </summary>
 Public Class StackTests
 
@@ -41,74 +41,6 @@ Public Class StackTests
         Finally
             File.Delete(path)
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' SaveCurrentSetting lists projects from SettingList and then writes it over file_2, so
-    ''' SettingList must hold the templates already in the file before any template was opened.
-    ''' </summary>
-    <Fact>
-    Public Sub SettingList_FirstUse_ReadsTheTemplatesFile()
-        Dim existed As Boolean = File.Exists(AppState.file_2)
-        Directory.CreateDirectory(AppState.DataFolder)
-        If Not existed Then
-            Dim list As New Class_Settings_2()
-            list.Add(Template("Walls", "Red"))
-            list.XMLSerialize(AppState.file_2)
-        End If
-        Try
-            Dim expected = Class_Settings_2.XMLDeserialize(AppState.file_2).Select(Function(s) s.Project & "|" & s.Name).ToArray()
-            Assert.NotEmpty(expected)
-            Assert.Equal(expected, AppState.SettingList.Select(Function(s) s.Project & "|" & s.Name).ToArray())
-        Finally
-            If Not existed Then File.Delete(AppState.file_2)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Window_OpenPFile lists a project's templates sorted by ProjectSortItem: by name, ignoring
-    ''' case.
-    ''' </summary>
-    <Fact>
-    Public Sub ProjectSortItem_SortsByNameIgnoringCase()
-        Dim files As New List(Of Class_Setting_2) From {Template("P", "beta"), Template("P", "Gamma"), Template("P", "Alpha")}
-        files.Sort(AddressOf AppState.ProjectSortItem)
-        Assert.Equal({"Alpha", "beta", "Gamma"}, files.Select(Function(s) s.Name).ToArray())
-    End Sub
-
-    ''' <summary>
-    ''' A typed project or template name becomes a folder or file name: characters Windows
-    ''' forbids there and outer spaces go.
-    ''' </summary>
-    <Fact>
-    Public Sub Formate_RemovesForbiddenCharactersAndOuterSpaces()
-        Assert.Equal("Walls old", AppState.Formate("  Wal\ls/ <old>:*?""|  "))
-    End Sub
-
-    ''' <summary>
-    ''' A rename is cancelled (Nothing) when the input box was cancelled (""); a name is kept as
-    ''' Formate leaves it.
-    ''' </summary>
-    <Fact>
-    Public Sub FileNameCheck_NothingForACancelledInput()
-        Assert.Null(AppState.FileNameCheck(""))
-        Assert.Equal("Red", AppState.FileNameCheck(" Red "))
-    End Sub
-
-    ''' <summary>
-    ''' The stack keeps at most StackCount pictures, newest first: a new one pushes the oldest
-    ''' out, and lowering the count drops the oldest.
-    ''' </summary>
-    <Fact>
-    Public Sub FIFOPictures_DropsTheOldest()
-        Dim first As New Picture(), second As New Picture(), third As New Picture()
-        Dim stack As New Class_FIFOPictures(2)
-        stack.Add(first)
-        stack.Add(second)
-        stack.Add(third)
-        Assert.Equal({third, second}, stack.ToArray())
-        stack.StackCount = 1
-        Assert.Equal({third}, stack.ToArray())
     End Sub
 
 End Class

@@ -233,6 +233,7 @@ Partial Public Class Window_Brick
 
             Dim writepath_DI As String
             writepath_DI = DataFolder & "Templates"
+            Directory.CreateDirectory(writepath_DI)
 
             For Each F As String In OTMPL.Files
 

@@ -25,7 +25,7 @@ Partial Public Module AppState
     Public Sub SetIndex()
         MainWindow.Pnl_TexStack.Children.Clear()
         For i As Integer = 0 To Pictures.Count - 1
-            Dim img As New System.Windows.Controls.Image With {.Source = Pictures(i).Image, .Tag = i, .Height = 60, .Stretch = System.Windows.Media.Stretch.Uniform}
+            Dim img As New System.Windows.Controls.Image With {.Source = Pictures(i).Image, .Tag = i, .Height = 90, .Stretch = System.Windows.Media.Stretch.Uniform}
             AddHandler img.MouseLeftButtonUp, AddressOf SelectedImage
             Dim cell As New System.Windows.Controls.Border With {.Child = img, .Margin = New System.Windows.Thickness(2),
                 .BorderThickness = New System.Windows.Thickness(2), .BorderBrush = System.Windows.Media.Brushes.Transparent}
