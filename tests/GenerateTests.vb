@@ -46,14 +46,15 @@ Public Class GenerateTests
     ''' fails and the render stops; an end stone of no width is not drawn.
     ''' </summary>
     <Theory>
-    <InlineData(Class_StructureRuns.WallClosure.MatchingEdge)>
-    <InlineData(Class_StructureRuns.WallClosure.Symetric)>
-    <InlineData(Class_StructureRuns.WallClosure.Cut)>
-    <InlineData(Class_StructureRuns.WallClosure.BrickUp)>
-    <InlineData(Class_StructureRuns.WallClosure.TileAble)>
-    <InlineData(Class_StructureRuns.WallClosure.OverEdge)>
-    Public Sub PlainBond_EveryStoneLiesInsideTheWall(ByVal Closure As Class_StructureRuns.WallClosure)
-        Dim Runs As Class_StructureRuns = Build("Running Bond", Closure)
+    <InlineData(0)>
+    <InlineData(1)>
+    <InlineData(2)>
+    <InlineData(3)>
+    <InlineData(4)>
+    <InlineData(5)>
+    Public Sub PlainBond_EveryStoneLiesInsideTheWall(ByVal Closure As Integer)
+        ' Every WallClosure, by number (theories with arguments of the program's types are not found).
+        Dim Runs As Class_StructureRuns = Build("Running Bond", CType(Closure, Class_StructureRuns.WallClosure))
         Dim WallWidth As Integer = Runs.StructureWidth
         For Row As Integer = 1 To 4
             Dim Stones As List(Of Double()) = WalkRow(Runs, WallWidth)

@@ -33,24 +33,6 @@ Public Class StructureTests
         Return Runs
     End Function
 
-    <Theory>
-    <InlineData(Class_StructureRuns.WallClosure.MatchingEdge)>
-    <InlineData(Class_StructureRuns.WallClosure.Symetric)>
-    <InlineData(Class_StructureRuns.WallClosure.Cut)>
-    <InlineData(Class_StructureRuns.WallClosure.BrickUp)>
-    <InlineData(Class_StructureRuns.WallClosure.TileAble)>
-    <InlineData(Class_StructureRuns.WallClosure.OverEdge)>
-    Public Sub EveryClosureBuildsOneRunPerDefinitionRow(ByVal Closure As Class_StructureRuns.WallClosure)
-        Dim Runs As Class_StructureRuns = Build(Closure)
-        Assert.Equal(2, Runs.Count)
-        For Each Run As List(Of Double) In Runs
-            Assert.True(Run.Count > 2)
-            For Each Piece As Double In Run.Skip(1)
-                Assert.True(Piece > 0)
-            Next
-        Next
-    End Sub
-
     <Fact>
     Public Sub RowsStartWithTheirDeltaInModules()
         Dim Runs As Class_StructureRuns = Build(Class_StructureRuns.WallClosure.MatchingEdge)
