@@ -93,9 +93,16 @@ Partial Public Module AppState
     ''' stays until the next call.
     ''' </summary>
     Public Sub OPEN_TEXTURE()
-        Dim di As New System.IO.DirectoryInfo(DataFolder & "Templates")
+        DeleteFiles(DataFolder & "Templates", "*.png")
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the files of a folder that fit the pattern; a file still open stays.
+    ''' </summary>
+    Friend Sub DeleteFiles(ByVal Folder As String, ByVal Pattern As String)
+        Dim di As New System.IO.DirectoryInfo(Folder)
         If Not di.Exists Then Exit Sub
-        For Each fi As System.IO.FileInfo In di.GetFiles("*.png")
+        For Each fi As System.IO.FileInfo In di.GetFiles(Pattern)
             Try
                 fi.Delete()
             Catch

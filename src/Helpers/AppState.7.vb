@@ -66,14 +66,7 @@ Partial Public Module AppState
     ''' still open stays.
     ''' </summary>
     Public Sub RemTempo()
-        Dim TempDir As New System.IO.DirectoryInfo(DataFolder & "Temp")
-        If Not TempDir.Exists Then Exit Sub
-        For Each fi As System.IO.FileInfo In TempDir.GetFiles()
-            Try
-                fi.Delete()
-            Catch
-            End Try
-        Next
+        DeleteFiles(DataFolder & "Temp", "*")
     End Sub
 
     ''' <summary>
