@@ -62,25 +62,7 @@ Partial Public Class Window_Brick
     ''' When neither image is loaded the limits are left unchanged.
     ''' </summary>
     Private Sub OnScaleChanged(ByVal o As Object, ByVal e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sld_Scale.ValueChanged
-        If MainImage Is Nothing Then
-
-            If TextureImage IsNot Nothing Then
-                MainWindow.TB_SHeight.Tag.MaxVal = TextureImage.PixelHeight / Sld_Scale.Value
-                MainWindow.TB_SWidth.Tag.MaxVal = TextureImage.PixelWidth / Sld_Scale.Value
-            End If
-
-        Else
-
-            If TextureImage IsNot Nothing Then
-                MainWindow.TB_SHeight.Tag.MaxVal = Math.Min(0.9 * MainImage.PixelHeight, TextureImage.PixelHeight) / Sld_Scale.Value
-                MainWindow.TB_SWidth.Tag.MaxVal = Math.Min(0.9 * MainImage.PixelWidth, TextureImage.PixelWidth) / Sld_Scale.Value
-            Else
-                ' A main image with no texture sets both limits to -1.
-                MainWindow.TB_SHeight.Tag.MaxVal = -1
-                MainWindow.TB_SWidth.Tag.MaxVal = -1
-            End If
-
-        End If
+        Call DoReset()
         ' This runs after the limits change so the current box values are checked against the new
         ' limits.
         Call RestrictText(TB_SHeight)

@@ -166,7 +166,7 @@ Partial Public Module AppState
 
     ''' <summary>
     ''' Sets the stone height and width limits (MaxVal of the boxes' Tags) from the loaded
-    ''' textures, by OnScaleChanged's rule: texture size / scale, capped by 90% of the groove
+    ''' textures and the scale slider (OnScaleChanged runs it): texture size / scale, capped by 90% of the groove
     ''' texture when one is loaded; -1 (no limit) for a groove texture alone; unchanged when
     ''' neither is loaded.
     ''' </summary>
