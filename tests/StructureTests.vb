@@ -67,6 +67,22 @@ Public Class StructureTests
         Assert.Null(Runs(5))
     End Sub
 
+    ''' <summary>
+    ''' The shipped structure list (read as AppState.ReadStructures reads it): the window shows the
+    ''' height options for names holding "Toko" and the overlap and shadow for "Corner", while the
+    ''' renderer uses them for "Ridge" and "NGStone", so each name holds both or neither.
+    ''' </summary>
+    <Fact>
+    Public Sub ShippedStructures_NamesMeetTheRendererAndBuildRows()
+        For Each Line As String In IO.File.ReadAllLines(IO.Path.Combine(AppContext.BaseDirectory, "Data", "Structures.txt"))
+            If Line.Trim = "" Or Line.StartsWith("#") Then Continue For
+            Dim Parts() As String = Line.Split("|"c, 3)
+            Assert.Equal(Parts(0).Contains("Toko"), Parts(0).Contains("Ridge"))
+            Assert.Equal(Parts(0).Contains("Corner"), Parts(0).Contains("NGStone"))
+            Assert.True(New Class_StructDefinition(Parts(0), Parts(2)).Rows > 0, Parts(0))
+        Next
+    End Sub
+
     <Fact>
     Public Sub ArcFromPitchAndSpan()
         Dim Arc As New Class_ArcSegmentCalc

@@ -127,7 +127,11 @@ Partial Public Class Window_Brick
     ''' </summary>
     Private Sub OnEnterKeyStartGuard(ByVal sender As Object, ByVal e As KeyEventArgs)
         If e.Key = Key.Enter Or e.Key = Key.Return Then
-            If Btn_Start.IsFocused = False Then Btn_Start_Click(Nothing, Nothing)
+            ' Start takes the focus first, as a click does, so the box left runs its LostFocus check.
+            If Btn_Start.IsFocused = False Then
+                Btn_Start.Focus()
+                Btn_Start_Click(Nothing, Nothing)
+            End If
         End If
     End Sub
 

@@ -167,19 +167,19 @@ Partial Public Module AppState
     ''' <summary>
     ''' Sets the stone height and width limits (MaxVal of the boxes' Tags) from the loaded
     ''' textures and the scale slider (OnScaleChanged runs it): texture size / scale, capped by 90% of the groove
-    ''' texture when one is loaded; -1 (no limit) for a groove texture alone; unchanged when
-    ''' neither is loaded.
+    ''' texture when one is loaded, rounded down so that the largest stone fits the texture; -1 (no
+    ''' limit) for a groove texture alone; unchanged when neither is loaded.
     ''' </summary>
     Public Sub DoReset()
         Dim W As Window_Brick = MainWindow
         If MainImage Is Nothing Then
             If TextureImage IsNot Nothing Then
-                W.TB_SHeight.Tag.MaxVal = TextureImage.PixelHeight / W.Sld_Scale.Value
-                W.TB_SWidth.Tag.MaxVal = TextureImage.PixelWidth / W.Sld_Scale.Value
+                W.TB_SHeight.Tag.MaxVal = Math.Floor(TextureImage.PixelHeight / W.Sld_Scale.Value)
+                W.TB_SWidth.Tag.MaxVal = Math.Floor(TextureImage.PixelWidth / W.Sld_Scale.Value)
             End If
         ElseIf TextureImage IsNot Nothing Then
-            W.TB_SHeight.Tag.MaxVal = Math.Min(0.9 * MainImage.PixelHeight, TextureImage.PixelHeight) / W.Sld_Scale.Value
-            W.TB_SWidth.Tag.MaxVal = Math.Min(0.9 * MainImage.PixelWidth, TextureImage.PixelWidth) / W.Sld_Scale.Value
+            W.TB_SHeight.Tag.MaxVal = Math.Floor(Math.Min(0.9 * MainImage.PixelHeight, TextureImage.PixelHeight) / W.Sld_Scale.Value)
+            W.TB_SWidth.Tag.MaxVal = Math.Floor(Math.Min(0.9 * MainImage.PixelWidth, TextureImage.PixelWidth) / W.Sld_Scale.Value)
         Else
             W.TB_SHeight.Tag.MaxVal = -1
             W.TB_SWidth.Tag.MaxVal = -1

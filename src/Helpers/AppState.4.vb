@@ -40,7 +40,7 @@ Partial Public Module AppState
     ''' How far stones stray from their place (0 none, 1 the most): 1 - Sld_Variance / 100. Saved
     ''' as mylastVariance.
     ''' </summary>
-    Public Irregularity As Double
+    Public Irregularity As Double = 1
 
     ''' <summary>
     ''' Angle added to the stone angles of the unrolled arch rows (less 180, so 180 adds nothing).

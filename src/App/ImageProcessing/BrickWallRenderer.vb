@@ -642,7 +642,7 @@ Partial Module BrickWallRenderer
                                     AppState.TargetBitmap.WritePixels(New Int32Rect(CInt(posX), CInt(posY), writeWidth, writeHeight), pixels, CShort(runWidth + jointExtra) * 4, 0)
                                 Else
                                     ReDim pixels(runWidth * rowHeight * 4)
-                                    AppState.RenderBuffer.CopyPixels(pixels, runWidth * 4, 0)
+                                    AppState.RenderBuffer.CopyPixels(New Int32Rect(0, 0, runWidth, rowHeight), pixels, runWidth * 4, 0)
                                     AppState.TargetBitmap.WritePixels(New Int32Rect(CInt(posX), CInt(posY), runWidth, rowHeight), pixels, runWidth * 4, 0)
                                 End If
                             Catch ex As Exception
