@@ -222,7 +222,7 @@ Partial Public Class Window_Brick
         AppState.GeneralPreviewKeyUp(sender, e.Key.ToString)
     End Sub
 
-    Private Sub ForwardKeyToTextBox16(sender As Object, e As KeyEventArgs) Handles TB_EndAngle.PreviewKeyUp
+    Private Sub ForwardKeyToTextBox16(sender As Object, e As KeyEventArgs) Handles TB_EndAngle.PreviewKeyUp, TB_SCnt.PreviewKeyUp, TB_RCnt.PreviewKeyUp, TB_2CRCnt.PreviewKeyUp
         AppState.GeneralPreviewKeyUp(sender, e.Key.ToString)
     End Sub
 

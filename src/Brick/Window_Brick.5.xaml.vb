@@ -178,6 +178,7 @@ Partial Public Class Window_Brick
             sphA.RowHeights.AddRange(AppState.DefaultVariations)
         End If
         sphA.Setting = AppState.FillSetting(Nothing)
+        sphA.Setting.HeightVariations = sphA.RowHeights
 
         AppState.Pictures.Add(sphA)
         Lbl_TexCount.Content = AppState.Pictures.Count

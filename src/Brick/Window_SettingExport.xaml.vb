@@ -82,10 +82,10 @@ Public Class Window_SettingExport
 
     Private Sub BtnOK_Click(sender As Object, e As RoutedEventArgs) Handles Btn_OK.Click
         Dim MyZip As New ZipFile
-        ' UTF-8 keeps the comment's accented letters (the default code page has no č or ř); the
-        ' import reads it back the same way.
+        ' The comment and the entry names are always written in UTF-8, even where code page 437
+        ' would hold them (é, ü): the import reads them back as UTF-8.
         MyZip.AlternateEncoding = System.Text.Encoding.UTF8
-        MyZip.AlternateEncodingUsage = ZipOption.AsNecessary
+        MyZip.AlternateEncodingUsage = ZipOption.Always
         Dim Picture_Setting As Class_Setting_2 = Picture.Setting
         Dim Setting As New Class_Settings_2
         Dim MyDirInfo As New IO.DirectoryInfo(AppState.DataFolder + "\Export")

@@ -118,7 +118,9 @@ Partial Public Module AppState
             W.CB_Arc_Preset.Items.Add(Preset)
         Next
 
-        ' The structure comes first: the size boxes' handlers read the selected structure.
+        ' The mirror option comes before the structure, whose handler keeps it and shows it where
+        ' it applies. The structure comes first: the size boxes' handlers read the selected structure.
+        W.ChB_UseSecCol.IsChecked = S.mylastUse2Col
         W.CB_Structure.SelectedIndex = Math.Min(S.MylastStructIndex, W.CB_Structure.Items.Count - 1)
         SettingLoading = True
         _GroovePath = S.mylastGroovePath
@@ -188,7 +190,6 @@ Partial Public Module AppState
         For Each Item As ComboBoxItem In W.CB_ArcType.Items
             If CStr(Item.Content) = S.mylastArcType Then W.CB_ArcType.SelectedItem = Item
         Next
-        W.ChB_UseSecCol.IsChecked = S.mylastUse2Col
         W.ChB_UseBorderStone.IsChecked = S.mylastUseBorderStone
         W.ChB_SecRow.IsChecked = S.mylastModRow
         W.ChB_SecStone.IsChecked = S.mylastModStone
