@@ -12,7 +12,7 @@ Partial Module BrickWallRenderer
 ''' <summary>
 ''' Draws one curved band as two straight rows into TargetBitmap: the outer-radius row on top, then
 ''' a 4 px gap, then the inner-radius row. When a texture is smaller than a block, it shows a
-''' warning and returns False before anything is copied to the target.
+''' warning and returns False before anything is copied to the target; else it returns True.
 ''' </summary>
 Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, startAngle As Double, endAngle As Double, stepAngle As Double, spanAngle As Double, brickHeight As Short, brickWidth As Short, outerJoint As Double, innerJoint As Double, mortarWidth As Short, bevelSize As Double, itemHeight As Double, item As Brick.Class_StructDefinition, bevelDepth As Double, Optional innerSplitAngle As Double = 0, Optional outerSplitAngle As Double = 0) As Boolean
         Dim innerFullWidth, outerFullWidth As Short
@@ -71,7 +71,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
         ' the two rows.
         RenderBuffer = New RenderTargetBitmap(Max(outerWidth, innerWidth), brickHeight * 2 + 4, 96, 96, PixelFormats.Pbgra32)
 
-        MainWindow.Img_TargTex.Height = brickHeight * 2 + 1
+        MainWindow.Img_TargTex.Height = brickHeight * 2 + 4
         MainWindow.Img_TargTex.Width = Max(outerWidth, innerWidth)
 
         TargetBitmap = New WriteableBitmap(Max(outerWidth, innerWidth), brickHeight * 2 + 4, 96, 96, PixelFormats.Bgra32, Nothing)
@@ -204,9 +204,17 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
             shade = NormalizeAngle(angle, NormalizeAngle(MainWindow.Sld_Ilum.Value, -90))
 
             If Not Texture3Source Is Nothing Then
+                If Min(Texture3Source.PixelWidth - closingWidth, Texture3Source.PixelHeight - brickHeight) < 0 Then
+                    MsgBox(StringTable.GetString(11666), MsgBoxStyle.Exclamation, StringTable.GetString(11588))
+                    Return False
+                End If
                 cropRect = New Int32Rect(rnd.Next(Texture3Source.PixelWidth - closingWidth), rnd.Next(Texture3Source.PixelHeight - brickHeight), closingWidth, brickHeight)
                 brickBrush = New ImageBrush(New CroppedBitmap(Texture3Source, cropRect))
             Else
+                If Min(TextureImage.PixelWidth - closingWidth, TextureImage.PixelHeight - brickHeight) < 0 Then
+                    MsgBox(StringTable.GetString(11916), MsgBoxStyle.Exclamation, StringTable.GetString(11588))
+                    Return False
+                End If
                 cropRect = New Int32Rect(rnd.Next(TextureImage.PixelWidth - closingWidth), rnd.Next(TextureImage.PixelHeight - brickHeight), closingWidth, brickHeight)
                 brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
             End If
@@ -324,12 +332,20 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                 shift = innerJoint
             End If
             brickCount += 1
-            shade = NormalizeAngle(angle, 45)
+            shade = NormalizeAngle(angle, NormalizeAngle(MainWindow.Sld_Ilum.Value, -90))
 
             If Not Texture2Source Is Nothing And brickCount Mod 2 = 0 Then
+                If Min(Texture2Source.PixelWidth - (brickWidth + extraWidth), Texture2Source.PixelHeight - brickHeight) < 0 Then
+                    MsgBox(StringTable.GetString(11666), MsgBoxStyle.Exclamation, StringTable.GetString(11588))
+                    Return False
+                End If
                 cropRect = New Int32Rect(rnd.Next(Texture2Source.PixelWidth - (brickWidth + extraWidth)), rnd.Next(Texture2Source.PixelHeight - brickHeight), brickWidth + extraWidth, brickHeight)
                 brickBrush = New ImageBrush(New CroppedBitmap(Texture2Source, cropRect))
             Else
+                If Min(TextureImage.PixelWidth - (brickWidth + extraWidth), TextureImage.PixelHeight - brickHeight) < 0 Then
+                    MsgBox(StringTable.GetString(11916), MsgBoxStyle.Exclamation, StringTable.GetString(11588))
+                    Return False
+                End If
                 cropRect = New Int32Rect(rnd.Next(TextureImage.PixelWidth - (brickWidth + extraWidth)), rnd.Next(TextureImage.PixelHeight - brickHeight), brickWidth + extraWidth, brickHeight)
                 brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
             End If
@@ -361,14 +377,22 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
             shade = NormalizeAngle(angle, NormalizeAngle(MainWindow.Sld_Ilum.Value, -90))
 
             If Not Texture3Source Is Nothing Then
+                If Min(Texture3Source.PixelWidth - closingWidth, Texture3Source.PixelHeight - brickHeight) < 0 Then
+                    MsgBox(StringTable.GetString(11666), MsgBoxStyle.Exclamation, StringTable.GetString(11588))
+                    Return False
+                End If
                 cropRect = New Int32Rect(rnd.Next(Texture3Source.PixelWidth - closingWidth), rnd.Next(Texture3Source.PixelHeight - brickHeight), closingWidth, brickHeight)
                 brickBrush = New ImageBrush(New CroppedBitmap(Texture3Source, cropRect))
             Else
+                If Min(TextureImage.PixelWidth - closingWidth, TextureImage.PixelHeight - brickHeight) < 0 Then
+                    MsgBox(StringTable.GetString(11916), MsgBoxStyle.Exclamation, StringTable.GetString(11588))
+                    Return False
+                End If
                 cropRect = New Int32Rect(rnd.Next(TextureImage.PixelWidth - closingWidth), rnd.Next(TextureImage.PixelHeight - brickHeight), closingWidth, brickHeight)
                 brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
             End If
 
-            dc = DrawWall(closingWidth, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - innerJoint, brickHeight + 4, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
+            dc = DrawWall(closingWidth + innerJoint, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - innerJoint, brickHeight + 4, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
             posX += closingWidth + Round(Max(innerJoint, 0) + mortarWidth + 0.5)
             angle = 360 - spanAngle + (AngleOffset - 180)
 
@@ -435,6 +459,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
         pixels = New Byte(Max(outerWidth, innerWidth) * (brickHeight * 2 + 4) * 4) {}
         RenderBuffer.CopyPixels(pixels, Max(outerWidth, innerWidth) * 4, 0)
         TargetBitmap.WritePixels(New Int32Rect(0, 0, Max(outerWidth, innerWidth), brickHeight * 2 + 4), pixels, Max(outerWidth, innerWidth) * 4, 0)
+        Return True
     End Function
 
 #End Region

@@ -83,13 +83,13 @@ l_Return:
         Dim kind As Class_ContourPen.ContourType
         Dim dx As Double = endPoint.X - startPoint.X
         Dim dy As Double = endPoint.Y - startPoint.Y
-        Dim slope As Double = dy / dx
+        Dim slope As Double = If(dx = 0 And dy = 0, 0, dy / dx)
         angle = System.Math.Atan(slope) * 180 / Math.PI
         ' Atan gives only -90 to 90, so the signs of dx and dy choose how the angle is mapped onto
         ' a full turn.
         If (dx >= 0 And dy >= 0) Then
         ElseIf (dx <= 0 And dy >= 0) Then
-            angle = 90 - angle
+            angle = NormalizeAngle(180, angle)
         ElseIf (dx <= 0 And dy <= 0) Then
             angle = NormalizeAngle(180, angle)
         ElseIf (dx >= 0 And dy <= 0) Then

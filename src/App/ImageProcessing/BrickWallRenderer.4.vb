@@ -424,11 +424,12 @@ Partial Module BrickWallRenderer
 
       If RoundTL Then
         ' On each lit side the corner extent shrinks by Ilum2. When either extent drops below half
-        ' the radius, a straight line replaces the arc. For example, a radius of 6 with
-        ' ContourWidth 8 gives Ilum2 4 and an extent of 2, which is below 3.
+        ' the radius, a straight line in the corner's own pen replaces the arc. For example, a
+        ' radius of 6 with ContourWidth 8 gives Ilum2 4 and an extent of 2, which is below 3.
         If (CornerTL.Width < (RadiusTL / 2)) Or (CornerTL.Height < (RadiusTL / 2)) Then
 
           BrickStack.Segments.Add(New Media.LineSegment(DrawTL, True))
+          Cutting_color = Cutting_TL.CPen
 
         Else
           ' A LinearGradientBrush at angle 90 blends from top to bottom, so a rounded corner
@@ -483,6 +484,7 @@ Partial Module BrickWallRenderer
         If (CornerTR.Width < (RadiusTR / 2)) Or (CornerTR.Height < (RadiusTR / 2)) Then
 
           BrickStack.Segments.Add(New Media.LineSegment(DrawRT, True))
+          Cutting_color = Cutting_TR.CPen
 
         Else
           Cutting_color = New Media.Pen(New Media.LinearGradientBrush(Cutting_Top.CColor, Cutting_Right.CColor, 90),
@@ -531,6 +533,7 @@ Partial Module BrickWallRenderer
       If RoundBR Then
         If (CornerBR.Width < (RadiusBR / 2)) Or (CornerBR.Height < (RadiusBR / 2)) Then
           BrickStack.Segments.Add(New Media.LineSegment(DrawBR, True))
+          Cutting_color = Cutting_BR.CPen
         Else
 
           Cutting_color = New Media.Pen(New Media.LinearGradientBrush(Cutting_Right.CColor, Cutting_Bottom.CColor, 90),
@@ -577,6 +580,7 @@ Partial Module BrickWallRenderer
       If RoundBL Then
         If (CornerBL.Width < (RadiusBL / 2)) Or (CornerBL.Height < (RadiusBL / 2)) Then
           BrickStack.Segments.Add(New Media.LineSegment(DrawLB, True))
+          Cutting_color = Cutting_BL.CPen
         Else
           Cutting_color = New Media.Pen(New Media.LinearGradientBrush(Cutting_Left.CColor, Cutting_Bottom.CColor, 90),
                                         ContourWidth)

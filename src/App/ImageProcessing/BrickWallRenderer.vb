@@ -174,7 +174,7 @@ Partial Module BrickWallRenderer
             alternate = True
             ' Starting one below rowCount makes the first increment land on rowCount itself, a
             ' multiple of rowCount, so the first row already sets up _forceCount.
-            imageRow = CShort(CInt(AppState.MainWindow.TB_RCnt.Text) - 1)
+            imageRow = CShort(rowCount - 1)
             ' _forceCount lives outside this function. Zeroing it keeps a count left from an
             ' earlier render from holding rows here.
             _forceCount = 0
@@ -339,7 +339,7 @@ Partial Module BrickWallRenderer
                                     stoneImage = ChooseStoneImage(imageRow, stoneNumber, alternateIndex, extendDown Or AppState.Runs.IsEndRun, rowCount, stoneCount)
                                     cropRect = New Int32Rect(cropRandom.Next(stoneImage.PixelWidth - runWidth - 1), cropRandom.Next(stoneImage.PixelHeight - rowHeight), CInt(runWidth / 2), CInt(rowHeight / 2))
                                     stoneBrush = New ImageBrush(New CroppedBitmap(stoneImage, cropRect))
-                                    sideCtx = DrawWall((runWidth - jointWidth) / 2, CShort((rowHeight - jointHeight) / 2), edgeRadius, edgeDepth, sideCtx, stoneBrush, contourWidth, extendDown, isEndRun, definition.Name, (runWidth - jointWidth) / 2 + jointWidth + offsetX, offsetX, AppState.LightAngle, False, False, False, False, False, False, 0, 0, False, False, False, False)
+                                    sideCtx = DrawWall((runWidth - jointWidth) / 2, CShort((rowHeight - jointHeight) / 2), edgeRadius, edgeDepth, sideCtx, stoneBrush, contourWidth, extendDown, isEndRun, definition.Name, (runWidth - jointWidth) / 2 + jointWidth + offsetX, offsetY, AppState.LightAngle, False, False, False, False, False, False, 0, 0, False, False, False, False)
                                     stoneImage = ChooseStoneImage(imageRow, stoneNumber, alternateIndex, extendDown Or AppState.Runs.IsEndRun, rowCount, stoneCount)
                                     cropRect = New Int32Rect(cropRandom.Next(stoneImage.PixelWidth - runWidth - 1), cropRandom.Next(stoneImage.PixelHeight - rowHeight), runWidth, CInt(rowHeight / 2))
                                     stoneBrush = New ImageBrush(New CroppedBitmap(stoneImage, cropRect))
