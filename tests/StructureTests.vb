@@ -43,6 +43,27 @@ Public Class StructureTests
         Assert.Equal(2.0, Build(Class_StructureRuns.WallClosure.Symetric)(0)(0))
     End Sub
 
+    ''' <summary>
+    ''' BuildStructure's rules: the wall takes the whole bricks nearest the target, start pieces
+    ''' over four modules alternate from row to row, a row's closing piece does not hang on the row
+    ''' before, and the cursors read row 0 once the rows are built.
+    ''' </summary>
+    <Fact>
+    Public Sub RowsFollowTheBondRules()
+        Dim Wall As Class_StructureRuns = Build(Class_StructureRuns.WallClosure.MatchingEdge)
+        ' 600 / 27 is 22.2 bricks: 22 of them, less one joint.
+        Assert.Equal(CShort(22 * 27 - 2), Wall.StructureWidth)
+        Assert.Equal(Wall(0)(Wall(0).Count - 1), Wall.EndRun)
+        Dim Five As New Class_StructureRuns(Class_StructureRuns.WallClosure.MatchingEdge, 2, 106, 600, New Class_StructDefinition("Bond", "5,4;5,4"))
+        Assert.True(Five.StructureWidth > 0)
+        Assert.Equal(3 * 27.0, Five(0)(1))
+        Assert.Equal(2 * 27.0, Five(1)(1))
+        Dim Alone As New Class_StructureRuns(Class_StructureRuns.WallClosure.MatchingEdge, 2, 106, 600, New Class_StructDefinition("Bond", "1,4"))
+        Dim After As New Class_StructureRuns(Class_StructureRuns.WallClosure.MatchingEdge, 2, 106, 600, New Class_StructDefinition("Bond", "4,4;1,4"))
+        Assert.True(Alone.StructureWidth > 0 And After.StructureWidth > 0)
+        Assert.Equal(Alone(0), After(1))
+    End Sub
+
     <Fact>
     Public Sub GetNextRunReportsStartAndEndAndWrapsToRowZero()
         Dim Runs As New Class_StructureRuns(New List(Of List(Of Double)) From {

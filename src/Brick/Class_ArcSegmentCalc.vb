@@ -91,8 +91,8 @@ Public Class Class_ArcSegmentCalc
             dbAngle = Angle
         End If
 
-        ' A degenerate arc gives an empty rect rather than a size.
-        If dbRadius = -1 Or dbAngle = 0 Then
+        ' A degenerate arc (radius -1, scaled or not) gives an empty rect rather than a size.
+        If dbRadius < 0 Or dbAngle = 0 Then
             Return (New Int32Rect(0, 0, 0, 0))
         End If
 
@@ -135,21 +135,21 @@ Public Class Class_ArcSegmentCalc
         dbDX = Math.Max(dbEndPoint.X, dbInnerEndPoint.X) + dbCentre
 
         ' Check Y Coordinate
-        If Math.Abs(dbBeginAngle) < 90 And Math.Abs(dbEndAngle) < 90 Then
+        If Math.Abs(dbBeginAngle) < Math.PI / 2 And Math.Abs(dbEndAngle) < Math.PI / 2 Then
             ' Both Less
             dbDY = dbCentreY - Math.Max(dbInnerStartPoint.Y, dbInnerEndPoint.Y)
             dbSY = dbCentreY - Math.Min(dbStartPoint.Y, dbEndPoint.Y)
-        ElseIf Math.Abs(dbBeginAngle) > 90 And Math.Abs(dbEndAngle) < 90 Then
+        ElseIf Math.Abs(dbBeginAngle) > Math.PI / 2 And Math.Abs(dbEndAngle) < Math.PI / 2 Then
             ' Start Angle > 90 and End angle < 90
             ' It happens also when StartAngle is 270 and EndAngle is 90
             ' so it is 180, or just like 100 and 300 when we make the delta..
             dbDY = dbCentreY - dbInnerEndPoint.Y
             dbSY = dbCentreY + dbInnerStartPoint.Y
-        ElseIf Math.Abs(dbBeginAngle) < 90 And Math.Abs(dbEndAngle) > 90 Then
+        ElseIf Math.Abs(dbBeginAngle) < Math.PI / 2 And Math.Abs(dbEndAngle) > Math.PI / 2 Then
             ' Start Angle < 90 and End angle > 90
             dbDY = dbCentreY - dbInnerStartPoint.Y
             dbSY = dbCentreY + dbInnerEndPoint.Y
-        ElseIf Math.Abs(dbBeginAngle) > 90 And Math.Abs(dbEndAngle) > 90 Then
+        ElseIf Math.Abs(dbBeginAngle) > Math.PI / 2 And Math.Abs(dbEndAngle) > Math.PI / 2 Then
             ' Both More
             dbDY = dbCentreY + Math.Max(dbInnerStartPoint.Y, dbInnerEndPoint.Y)
             dbSY = dbCentreY + Math.Min(dbStartPoint.Y, dbEndPoint.Y)

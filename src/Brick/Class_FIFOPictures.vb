@@ -25,15 +25,15 @@ Public Class Class_FIFOPictures
     ''' </summary>
     Public Overloads Sub Add(ByVal pict As Picture)
         MyBase.Insert(0, pict)
-        If Count = StackLimit + 1 Then
+        While Count > StackLimit
             RemoveAt(StackLimit)
-        End If
+        End While
     End Sub
     Public Overloads Sub Insert(ByVal Index As Int16, ByVal item As Picture)
         MyBase.Insert(0, item)
-        If Count = StackLimit + 1 Then
+        While Count > StackLimit
             RemoveAt(StackLimit)
-        End If
+        End While
     End Sub
     Public Property StackCount() As Int16
         Get

@@ -95,6 +95,7 @@ Public Class Class_HelpItem
     ''' </summary>
     Public ReadOnly Property FontWeight As System.Windows.FontWeight
         Get
+            If String.IsNullOrEmpty(FontWeight_) Then Return System.Windows.FontWeights.Normal
             Return CType(_FontWeightConverter.ConvertFrom(FontWeight_), System.Windows.FontWeight)
         End Get
     End Property

@@ -27,7 +27,7 @@ Public Class Class_StructDefinition
             m_Rows.Add(New RowData(CDbl(RowDat(0)), CStr(RowDat(1))))
         Next
     End Sub
-    Public Sub Add(ByVal Delta As Short, ByVal cycle As String)
+    Public Sub Add(ByVal Delta As Double, ByVal cycle As String)
         m_Rows.Add(New RowData(Delta, cycle))
     End Sub
 

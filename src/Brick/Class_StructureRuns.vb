@@ -308,7 +308,7 @@ Public Class Class_StructureRuns
         dCurrentModularWidth = ((m_dSingleWidth - (3 * m_dGroove)) / 4) + m_dGroove
         '
         ' Horizontal Numbers of mattoni
-        oHorizBricksNumber = CType(m_idxTargetWidth / dCurrentModularWidth + 0.5, Int16)
+        oHorizBricksNumber = CType(Int(m_idxTargetWidth / dCurrentModularWidth + 0.5), Int16)
 
         ' Check if the verco has pure stecchetti number i.g. 4, 8, 12, 16...
         If InStr(m_structdef.Name, "VERCO") > 0 Then
@@ -320,7 +320,7 @@ Public Class Class_StructureRuns
             oHorizBricksNumber -= (oHorizBricksNumber Mod 10)
         End If
         ' Width of that structure
-        oStructureWidth = CType(oHorizBricksNumber * dCurrentModularWidth + 0.5, Int16)
+        oStructureWidth = CType(Int(oHorizBricksNumber * dCurrentModularWidth + 0.5), Int16)
         '
         Select Case m_yClosure
             Case WallClosure.MatchingEdge
@@ -403,7 +403,7 @@ Public Class Class_StructureRuns
                     ' and indifferently limits to 7 modules length.
                     If dCurrentDimension > 7 Then dCurrentDimension = 7
                     Try
-                        PrevStartLength = CType(Me.Item(idxNumRun - 1).Item(1) / dCurrentModularWidth, Int16)
+                        PrevStartLength = CType(Me.Item(idxNumRun - 2).Item(1) / dCurrentModularWidth, Int16)
                     Catch
                         PrevStartLength = 0
                     End Try
@@ -469,6 +469,8 @@ Public Class Class_StructureRuns
                     Else
                         ClosingLength = 3 * dCurrentModularWidth
                     End If
+                Else
+                    ClosingLength = 0
                 End If
             ElseIf m_yClosure = WallClosure.Symetric Then
                 ClosingLength = lastratio * dCurrentModularWidth
@@ -545,8 +547,10 @@ Public Class Class_StructureRuns
             idxNumRun += 1
         Next
 
-        ' The reported width is the end limit, not the sum of the laid pieces.
+        ' The reported width is the end limit, not the sum of the laid pieces. The cached row is
+        ' dropped, so ActualRun and EndRun read row 0 until GetNextRun steps on.
         m_idxStructureWidth = dDeltaEnd
+        StructureRun = Nothing
 
     End Sub
 

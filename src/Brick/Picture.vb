@@ -176,8 +176,8 @@ Public Class Picture
         MyBase.New()
     End Sub
     ''' <summary>
-    ''' Exceptions are swallowed here; callers must check HasError. The default limit is 325 x 210
-    ''' pixels.
+    ''' An exception sets HasError and ErrorMessage here; callers must check HasError. The default
+    ''' limit is 325 x 210 pixels.
     ''' </summary>
     Public Sub New(ByVal PicturePath As String, Optional ByVal LimitedSize As Boolean = True)
         MyBase.New()
@@ -185,6 +185,8 @@ Public Class Picture
             _LimitedSize = LimitedSize
             Me.Create_NewPicture(PicturePath, 325, 210)
         Catch ex As Exception
+            _ErrorMessage = ex.Message
+            _HasError = True
         End Try
     End Sub
 
@@ -214,7 +216,7 @@ Public Class Picture
         Dim dec As BitmapDecoder = Nothing
 
         Try
-            file = New FileStream(SourcePicturePath, FileMode.Open)
+            file = New FileStream(SourcePicturePath, FileMode.Open, FileAccess.Read)
             Select Case ImgFileName
                 Case "jpg"
                     ' OnLoad decodes the whole image at construction, which is why the stream can
@@ -327,13 +329,13 @@ Public Class Picture
         ThumbSelectionRect.Height = CInt(height / Scale - 0.5) * Scale
 
         Dim PictureThumb(((ThumbSelectionRect.Width / Scale) * (ThumbSelectionRect.Height / Scale) * 4) - 1) As Byte
-        Dim TmpPic As CroppedBitmap = New CroppedBitmap(Pic, ThumbSelectionRect)
+        Dim TmpPic As BitmapSource = New FormatConvertedBitmap(New CroppedBitmap(Pic, ThumbSelectionRect), PixelFormats.Bgra32, Nothing, 0)
 
         width = TmpPic.PixelWidth
         height = TmpPic.PixelHeight
 
         TmpScaledPixels = New Integer(3) {}
-        ' The buffer and stride assume Pic has 4 bytes per pixel.
+        ' The crop is converted to Bgra32, so every pixel has the 4 bytes the buffer and stride take.
         Pixels = New Byte(TmpPic.PixelWidth * TmpPic.PixelHeight * 4 - 1) {} 'FOR 4 Channel Color Picture (32 bits per pixel Rgba32, Bgra32, etc.)
         TmpPic.CopyPixels(Pixels, TmpPic.PixelWidth * 4, 0)
 
