@@ -16,10 +16,11 @@ Partial Public Class Window_Brick
 
         If CB_Structure.SelectedItem.Tag Is Nothing Then Exit Sub
 
+        ' This keeps the checkbox state before it is cleared, while it is shown: a hidden box was
+        ' cleared by the switch before. Only the Corner and Toko branches bring it back, so for
+        ' every other structure the option stays hidden and unchecked.
+        If ChB_UseSecCol.Visibility = Visibility.Visible Then AppState.SecStoneMemory.mylastUse2Col = ChB_UseSecCol.IsChecked
         ChB_UseSecCol.Visibility = Visibility.Collapsed
-        ' This keeps the checkbox state before it is cleared. Only the Corner and Toko branches
-        ' bring it back, so for every other structure the option stays hidden and unchecked.
-        AppState.SecStoneMemory.mylastUse2Col = ChB_UseSecCol.IsChecked
         ChB_UseSecCol.IsChecked = False
 
         ' This is a substring match, so any name containing "Corner" takes this branch. Arc, by
@@ -203,9 +204,9 @@ Partial Public Class Window_Brick
         If AppState.MainWindow Is Nothing Then Exit Sub
         If TB_OuterRad.Tag Is Nothing Then Exit Sub
 
-        ' Writing the minimum into an empty box raises TextChanged again, and that second pass
-        ' goes through the clamping below.
-        If sender.Text = "" Then sender.Text = sender.tag.minval
+        ' Writing the minimum into a box without a number (empty, or pasted text) raises
+        ' TextChanged again, and that second pass goes through the clamping below.
+        If Not IsNumeric(sender.Text) Then sender.Text = sender.tag.minval
 
         Dim ValueSetting As Class_ValueSetting = TB_OuterRad.Tag
 
@@ -232,7 +233,7 @@ Partial Public Class Window_Brick
         If AppState.MainWindow Is Nothing Then Exit Sub
         If TB_OuterRad.Tag Is Nothing Then Exit Sub
 
-        If sender.Text = "" Then sender.Text = sender.tag.minval
+        If Not IsNumeric(sender.Text) Then sender.Text = sender.tag.minval
 
         Dim ValueSetting As Class_ValueSetting = TB_OuterRad.Tag
 

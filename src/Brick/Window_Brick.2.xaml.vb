@@ -25,100 +25,100 @@ Partial Public Class Window_Brick
         SecStoneMemory.MyTexPath = DefaultDirectory
         SecStoneMemory.myLastImportPath = _ImportPath
 
-        ' An empty box stores a fixed default instead (7 here), so no stored setting is left
-        ' blank. Non-empty text goes through CDbl, which reads numbers in the current culture's
-        ' format.
-        If TB_SHeight.Text <> "" Then
+        ' A box without a number (empty or partly typed) stores a fixed default instead (7 here),
+        ' so no stored setting is left blank. A number goes through CDbl, which reads it in the
+        ' current culture's format.
+        If IsNumeric(TB_SHeight.Text) Then
             SecStoneMemory.MylastBrickHeight = CDbl(TB_SHeight.Text)
         Else
             SecStoneMemory.MylastBrickHeight = 7
         End If
 
-        If TB_SWidth.Text <> "" Then
+        If IsNumeric(TB_SWidth.Text) Then
             SecStoneMemory.MylastBrickWidth = CDbl(TB_SWidth.Text)
         Else
             SecStoneMemory.MylastBrickWidth = 25
         End If
 
-        If TB_Corner.Text <> "" Then
+        If IsNumeric(TB_Corner.Text) Then
             SecStoneMemory.MylastCorner = CDbl(TB_Corner.Text)
         Else
             SecStoneMemory.MylastCorner = 1.0
         End If
 
-        If TB_GH.Text <> "" Then
+        If IsNumeric(TB_GH.Text) Then
             SecStoneMemory.MylastGrooveHeight = CDbl(TB_GH.Text)
         Else
             SecStoneMemory.MylastGrooveHeight = 1.0
         End If
 
-        If TB_GV.Text <> "" Then
+        If IsNumeric(TB_GV.Text) Then
             SecStoneMemory.MylastGrooveWidth = CDbl(TB_GV.Text)
         Else
             SecStoneMemory.MylastGrooveWidth = 1.0
         End If
 
-        If TB_ShadWidth.Text <> "" Then
+        If IsNumeric(TB_ShadWidth.Text) Then
             SecStoneMemory.MylastShadowWidth = CDbl(TB_ShadWidth.Text)
         Else
             SecStoneMemory.MylastShadowWidth = 1.0
         End If
 
-        If TB_TH.Text <> "" Then
+        If IsNumeric(TB_TH.Text) Then
             SecStoneMemory.MylastTargetHeight = CDbl(TB_TH.Text)
         Else
             SecStoneMemory.MylastTargetHeight = 800
         End If
 
-        If TB_TW.Text <> "" Then
+        If IsNumeric(TB_TW.Text) Then
             SecStoneMemory.MylastTargetWidth = CDbl(TB_TW.Text)
         Else
             SecStoneMemory.MylastTargetWidth = 600
         End If
 
-        If TB_OverlapX.Text <> "" Then
+        If IsNumeric(TB_OverlapX.Text) Then
             SecStoneMemory.mylastOverlapX = CDbl(TB_OverlapX.Text)
         Else
             SecStoneMemory.mylastOverlapX = 0
         End If
 
-        If TB_OverlapY.Text <> "" Then
+        If IsNumeric(TB_OverlapY.Text) Then
             SecStoneMemory.mylastOverlapY = CDbl(TB_OverlapY.Text)
         Else
             SecStoneMemory.mylastOverlapY = 0
         End If
 
-        If TB_Pitch.Text <> "" Then
+        If IsNumeric(TB_Pitch.Text) Then
             SecStoneMemory.mylastpitch = CDbl(TB_Pitch.Text)
         Else
             SecStoneMemory.mylastpitch = 150
         End If
 
-        If TB_Span.Text <> "" Then
+        If IsNumeric(TB_Span.Text) Then
             SecStoneMemory.mylastspan = CDbl(TB_Span.Text)
         Else
             SecStoneMemory.mylastspan = 14
         End If
 
-        If TB_InnerRad.Text <> "" Then
+        If IsNumeric(TB_InnerRad.Text) Then
             SecStoneMemory.mylastInnerRad = CDbl(TB_InnerRad.Text)
         Else
             SecStoneMemory.mylastInnerRad = 60
         End If
 
-        If TB_OuterRad.Text <> "" Then
+        If IsNumeric(TB_OuterRad.Text) Then
             SecStoneMemory.mylastOuterRad = CDbl(TB_OuterRad.Text)
         Else
             SecStoneMemory.mylastOuterRad = 85
         End If
 
-        If TB_StartAngle.Text <> "" Then
+        If IsNumeric(TB_StartAngle.Text) Then
             SecStoneMemory.mylastStartAngle = CDbl(TB_StartAngle.Text)
         Else
             SecStoneMemory.mylastStartAngle = 0
         End If
 
-        If TB_EndAngle.Text <> "" Then
+        If IsNumeric(TB_EndAngle.Text) Then
             SecStoneMemory.mylastEndAngle = CDbl(TB_EndAngle.Text)
         Else
             SecStoneMemory.mylastEndAngle = 180
@@ -171,25 +171,26 @@ Partial Public Class Window_Brick
             SecStoneMemory.mylastArcType = CB_ArcType.SelectedItem.content
         End If
 
-        SecStoneMemory.mylastUse2Col = ChB_UseSecCol.IsChecked
+        ' A hidden mirror option was cleared; the structure handler kept the user's choice.
+        If ChB_UseSecCol.Visibility = Visibility.Visible Then SecStoneMemory.mylastUse2Col = ChB_UseSecCol.IsChecked
         SecStoneMemory.mylastUseBorderStone = ChB_UseBorderStone.IsChecked
         SecStoneMemory.mylastModRow = ChB_SecRow.IsChecked
         SecStoneMemory.mylastModStone = ChB_SecStone.IsChecked
 
         ' The count boxes use CInt, which rounds a decimal entry to a whole number with banker's
         ' rounding. For example, 2.5 becomes 2 and 3.5 becomes 4.
-        If TB_SCnt.Text <> "" Then
+        If IsNumeric(TB_SCnt.Text) Then
             SecStoneMemory.mylastSCnt = CInt(TB_SCnt.Text)
         Else
             SecStoneMemory.mylastSCnt = 2
         End If
 
-        If TB_RCnt.Text <> "" Then
+        If IsNumeric(TB_RCnt.Text) Then
             SecStoneMemory.mylastRCnt = CInt(TB_RCnt.Text)
         Else
             SecStoneMemory.mylastRCnt = 2
         End If
-        If TB_2CRCnt.Text <> "" Then
+        If IsNumeric(TB_2CRCnt.Text) Then
             SecStoneMemory.mylast2CCount = CInt(TB_2CRCnt.Text)
         Else
             SecStoneMemory.mylast2CCount = 1

@@ -164,6 +164,9 @@ Partial Public Class Window_Brick
                                 ' image.
                                 Dim templ_tmp = WriteTempImage(TargetBitmap)
                                 If templ_tmp = "" Then
+                                    ' A new template leaves the list again, so no later save
+                                    ' writes it without its PNG.
+                                    If added = True Then SettingList.Remove(N_TMPL)
                                     MsgBox("Source file not present." & vbNewLine & "Save aborted.", MsgBoxStyle.Exclamation, "Saving Error")
                                 Else
                                     Dim nful = New FileInfo(templ_tmp)
@@ -176,12 +179,14 @@ Partial Public Class Window_Brick
 
                                             ' The settings file is written only after the PNG copy
                                             ' succeeds. Pic.Setting is assigned at that point too,
-                                            ' so a failed copy leaves both unchanged.
+                                            ' so a failed copy leaves both unchanged, and a new
+                                            ' template leaves the list again.
                                             SettingList.XMLSerialize(file_2)
                                             Lbl_TextureName.Content = N_TMPL.Name
                                             Pic.Setting = N_TMPL
 
                                         Catch ex As Exception
+                                            If added = True Then SettingList.Remove(N_TMPL)
                                             MsgBox("Missing rights to write to file: " & writepath_FI.FullName & vbNewLine &
                                                    "Please check the file permissions or disable your Anti-Virus.",
                                                    MsgBoxStyle.Exclamation, "Saving Error")
@@ -340,6 +345,7 @@ Partial Public Class Window_Brick
                 saver.Position = 0
                 Dim SaveMap As New System.Drawing.Bitmap(saver)
                 SaveMap.Save(destination, System.Drawing.Imaging.ImageFormat.Png)
+                SaveMap.Dispose()
                 Clipboard.Clear()
                 Clipboard.SetData("PNG", destination)
 
@@ -347,6 +353,7 @@ Partial Public Class Window_Brick
 
             OPEN_TEXTURE()
 
+            saver.Close()
             saver = Nothing
         End If
     End Sub

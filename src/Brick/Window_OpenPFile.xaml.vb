@@ -289,7 +289,7 @@ Public Class Window_OpenPFile
                 End If
             Next
             AppState.SettingList.XMLSerialize(AppState.file_2)
-            TV_Project.Items.Remove(tip)
+            CType(tip.Parent, TreeViewItem).Items.Remove(tip)
         Else
             fn = InputBox("Set new name:", "Rename", ts2.Name)
             If fn.EndsWith(".bwp") Then fn = Replace(fn, ".bwp", "")
@@ -349,7 +349,7 @@ Public Class Window_OpenPFile
                 End If
             Next
             AppState.SettingList.XMLSerialize(AppState.file_2)
-            TV_Project.Items.Remove(tip)
+            CType(tip.Parent, TreeViewItem).Items.Remove(tip)
         Else
             If MsgBox("File '" & ts2.Name & "' will be deleted. Continue?", MsgBoxStyle.YesNo, "Delete file") = MsgBoxResult.Yes Then
                 Try
@@ -367,7 +367,7 @@ Public Class Window_OpenPFile
                         End If
                     Next
                     AppState.SettingList.XMLSerialize(AppState.file_2)
-                    TV_Project.Items.Remove(tip)
+                    CType(tip.Parent, TreeViewItem).Items.Remove(tip)
                 End If
             End If
         End If

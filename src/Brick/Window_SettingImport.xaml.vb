@@ -810,21 +810,31 @@ Partial Public Class Window_SettingImport
             Me.Cursor = Cursors.Wait
 
             'Vytahnout veskere objekty do slozky..
-            Me.Zip_File = ZipFile.Read(nfi.FullName, New ReadOptions With {.Encoding = System.Text.Encoding.UTF8})
+            Try
+                Me.Zip_File = ZipFile.Read(nfi.FullName, New ReadOptions With {.Encoding = System.Text.Encoding.UTF8})
 
-            For Each ze As ZipEntry In Me.Zip_File
+                For Each ze As ZipEntry In Me.Zip_File
 
-                ' Only entries whose resolved path stays under tmpArchivPath are written. Others
-                ' are skipped without notice.
-                If Me.IsEntryInsideFolder(tmpArchivPath, ze.FileName) Then
+                    ' Only entries whose resolved path stays under tmpArchivPath are written. Others
+                    ' are skipped without notice.
+                    If Me.IsEntryInsideFolder(tmpArchivPath, ze.FileName) Then
 
-                    ' Existing files are kept, so selecting an archive again reuses what an
-                    ' earlier selection unpacked instead of rewriting it.
-                    ze.Extract(tmpArchivPath, ExtractExistingFileAction.DoNotOverwrite)
+                        ' Existing files are kept, so selecting an archive again reuses what an
+                        ' earlier selection unpacked instead of rewriting it.
+                        ze.Extract(tmpArchivPath, ExtractExistingFileAction.DoNotOverwrite)
 
-                End If
+                    End If
 
-            Next
+                Next
+            Catch ex As Exception
+                ' A corrupt or protected archive: its error is shown, and it is closed and nothing
+                ' more is read from it.
+                Me.TBl_SettState.Text = ex.Message
+                Me.Cursor = Cursors.Arrow
+                Me.Lbl_WindowState.Content = ""
+                If Me.Zip_File IsNot Nothing Then Me.Zip_File.Dispose()
+                Exit Sub
+            End Try
 
             ''načtení obsahu cesty.
             dsts = Split(Me.Zip_File.Comment, sys_Info_Separator_Arch, 2)
