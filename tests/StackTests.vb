@@ -4,7 +4,7 @@ Imports Brick
 Imports Xunit
 
 ''' <summary>
-''' The templates file (Class_Settings_2 with projects and names) as SaveCurrentSetting and
+''' The templates file (Class_Settings_2 with projects and names) as SaveTemplate and
 ''' Window_OpenPFile use it. The stack and the name rules live in AppState, which needs WPF at
 ''' run time (its WPF-typed fields), so they are not tested here.
 ''' </summary>

@@ -28,7 +28,7 @@ Public Class Class_ArcSegmentCalc
         dbHalfSpan = Span / 2
         ' Example: Span 100, Pitch 20 gives HalfSpan 50 and Delta (2500 - 400) / 40 = 52.5, so
         ' Radius 72.5, half-angle asin(50/72.5) ≈ 43.6°, Start ≈ 226.4 and End ≈ 313.6.
-        dbDeltaL = (Math.Pow(dbHalfSpan, 2) - Math.Pow(Pitch, 2)) / CInt(2 * Pitch)
+        dbDeltaL = (Math.Pow(dbHalfSpan, 2) - Math.Pow(Pitch, 2)) / (2 * Pitch)
 
         ' Validate Delta
         If dbDeltaL < 0 Then

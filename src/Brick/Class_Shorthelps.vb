@@ -40,15 +40,15 @@ Public Class Class_Shorthelps
     ''' </summary>
     Public Function Get_Shorthelp(ByVal objname As String) As Class_Shorthelp
         Dim res As Class_Shorthelp = Nothing
-        Dim tmp As Boolean = False
+        Dim ShorthelpExists As Boolean = False
         ' The flag is needed because after a full loop res holds the last item, not Nothing.
         For Each res In Me
             If LCase(res.Obj) = LCase(objname) Then
-                tmp = True
+                ShorthelpExists = True
                 Exit For
             End If
         Next
-        If tmp = True Then Return res
+        If ShorthelpExists Then Return res
         Return Nothing
     End Function
 

@@ -20,11 +20,11 @@ Public Class Class_StructDefinition
     Public Sub New(ByVal Name As String, ByVal Data As String)
         Me.m_Name = Name
         Dim RowDat() As String
-        Dim tmpdat() As String = Split(Data, ";")
+        Dim RowsDat() As String = Split(Data, ";")
         Me.m_Rows = New ArrayList
-        For Each Dat As String In tmpdat
+        For Each Dat As String In RowsDat
             RowDat = Split(Dat, ",")
-            m_Rows.Add(New RowData(CDbl(RowDat(0)), CStr(RowDat(1))))
+            m_Rows.Add(New RowData(CDbl(RowDat(0)), RowDat(1)))
         Next
     End Sub
     Public Sub Add(ByVal Delta As Double, ByVal cycle As String)

@@ -140,7 +140,7 @@ Partial Public Class Window_Brick
 
     End Sub
 
-    Private Sub OnCommandClick(sender As Object, e As RoutedEventArgs) Handles Btn_SaveSetting.Click
+    Private Sub OnSaveSettingClick(sender As Object, e As RoutedEventArgs) Handles Btn_SaveSetting.Click
 
         AppState.SaveSetting()
 
@@ -175,7 +175,7 @@ Partial Public Class Window_Brick
     ''' The shadow width is capped at twice the corner value, so a corner of 400 allows at most 800.
     ''' A corner of 0 or less sets MaxVal to -1.
     ''' </summary>
-    Private Sub OnShadowWidthTextChanged(sender As Object, e As TextChangedEventArgs) Handles TB_Corner.TextChanged
+    Private Sub OnCornerTextChanged(sender As Object, e As TextChangedEventArgs) Handles TB_Corner.TextChanged
 
         ' This exits until the main window and the tags are set, so TextChanged raised while the
         ' XAML default texts are applied does nothing.
@@ -199,7 +199,7 @@ Partial Public Class Window_Brick
     ''' The outer radius must be at least the inner radius plus the stone width. With inner 100 and
     ''' the default width 65.517…, CInt rounds the width to 66, so the minimum is 166.
     ''' </summary>
-    Private Sub OnOuterRadiusTextChanged(sender As Object, e As TextChangedEventArgs) Handles TB_InnerRad.TextChanged
+    Private Sub OnInnerRadiusTextChanged(sender As Object, e As TextChangedEventArgs) Handles TB_InnerRad.TextChanged
 
         If AppState.MainWindow Is Nothing Then Exit Sub
         If TB_OuterRad.Tag Is Nothing Then Exit Sub

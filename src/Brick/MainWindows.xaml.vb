@@ -89,7 +89,7 @@ Partial Public Class Window_Brick
     End Sub
 
 
-    Private Sub OnDoubleRowChecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_HeightVar.Checked
+    Private Sub OnHeightVarChecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_HeightVar.Checked
         ChB_DoubleRow.IsEnabled = True
         ChB_UseLastHV.IsEnabled = True
         ' Even distribution needs double rows too, so it is enabled only when both boxes are
@@ -103,13 +103,13 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
-    Private Sub OnDoubleRowUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_HeightVar.Unchecked
+    Private Sub OnHeightVarUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_HeightVar.Unchecked
         ChB_DoubleRow.IsEnabled = False
         ChB_UseLastHV.IsEnabled = False
         ChB_EvenDist.IsEnabled = False
     End Sub
 
-    Private Sub OnEvenDistChecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_DoubleRow.Checked
+    Private Sub OnDoubleRowChecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_DoubleRow.Checked
         ChB_EvenDist.IsEnabled = True
     End Sub
 
@@ -117,7 +117,7 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
-    Private Sub OnEvenDistUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_DoubleRow.Unchecked
+    Private Sub OnDoubleRowUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ChB_DoubleRow.Unchecked
         ChB_EvenDist.IsEnabled = False
     End Sub
 
@@ -128,14 +128,14 @@ Partial Public Class Window_Brick
     Private Sub OnEnterKeyStartGuard(ByVal sender As Object, ByVal e As KeyEventArgs)
         If e.Key = Key.Enter Or e.Key = Key.Return Then
             ' Start takes the focus first, as a click does, so the box left runs its LostFocus check.
-            If Btn_Start.IsFocused = False Then
+            If Not Btn_Start.IsFocused Then
                 Btn_Start.Focus()
                 Btn_Start_Click(Nothing, Nothing)
             End If
         End If
     End Sub
 
-    Private Sub ShowOrActivatePreviewWindow(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_ToggleHelp.Click
+    Private Sub ShowOrActivateHelpWindow(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_ToggleHelp.Click
         ' Any failure in Activate is taken to mean the kept window is unusable, so a new one
         ' replaces it.
         If HelpWin IsNot Nothing Then
@@ -156,7 +156,7 @@ Partial Public Class Window_Brick
         ' While settings load, the loaded radio and visibility states must not be overwritten by
         ' this handler.
         If SettingLoading Then Exit Sub
-        If CB_ArcType.SelectedItem Is Nothing = False Then
+        If CB_ArcType.SelectedItem IsNot Nothing Then
             ' The arc entry forces span mode and shows the angle and preset controls. Every other
             ' type forces radius mode and hides them.
             If CB_ArcType.SelectedItem.Content = StringTable.GetString(17138) Then
@@ -208,11 +208,11 @@ Partial Public Class Window_Brick
         Call GeneralMouseWheel(sender, e)
     End Sub
 
-    Private Sub OnTextBoxMouseWheelPreview(sender As Object, e As MouseWheelEventArgs) Handles TB_RCnt.MouseWheel
+    Private Sub OnTextBoxMouseWheelRCnt(sender As Object, e As MouseWheelEventArgs) Handles TB_RCnt.MouseWheel
         Call GeneralMouseWheel(sender, e)
     End Sub
 
-    Private Sub OnSecStoneChecked(sender As Object, e As RoutedEventArgs) Handles ChB_Random.Checked
+    Private Sub OnRandomChecked(sender As Object, e As RoutedEventArgs) Handles ChB_Random.Checked
         ' The current state is saved before it is cleared, so unchecking ChB_Random can restore
         ' it.
         SecStoneMemory.mylastModStone = ChB_SecStone.IsChecked
@@ -225,7 +225,7 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
-    Private Sub OnSecStoneUnchecked(sender As Object, e As RoutedEventArgs) Handles ChB_Random.Unchecked
+    Private Sub OnRandomUnchecked(sender As Object, e As RoutedEventArgs) Handles ChB_Random.Unchecked
         ChB_SecStone.IsChecked = SecStoneMemory.mylastModStone
         ChB_SecStone.IsEnabled = True
         Sld_Occur.IsEnabled = False
@@ -249,7 +249,7 @@ Partial Public Class Window_Brick
     End Sub
 
 
-    Private Sub OnSHeightTextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TB_GH.TextChanged
+    Private Sub OnGHTextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TB_GH.TextChanged
         RestrictText(sender, StringTable.GetString(11660))
         If TB_SHeight IsNot Nothing Then
             ' Text set in XAML can raise this before TB_SHeight exists. Both boxes must hold
@@ -257,7 +257,7 @@ Partial Public Class Window_Brick
             StoneStepHeight = CDbl(TB_SHeight.Text) + CDbl(TB_GH.Text)
         End If
     End Sub
-    Private Sub OnSWidthTextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TB_GV.TextChanged
+    Private Sub OnGVTextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TB_GV.TextChanged
         RestrictText(sender, StringTable.GetString(11660))
         If TB_SWidth IsNot Nothing Then
             ' SWidth holds four stones with three joints between them. The step is one stone plus

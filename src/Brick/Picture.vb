@@ -46,14 +46,14 @@ Public Class Picture
             Return _Picture
         End Get
     End Property
-    Private _SaveState As Boolean = False
+    Private _IsUnsaved As Boolean = False
     ''' <summary>
     ''' Inverted flag: True after Save_Picture or Load_Picture succeeds, False after
     ''' Create_NewPicture until the next save.
     ''' </summary>
     Public ReadOnly Property SaveState() As Boolean
         Get
-            Return Not _SaveState
+            Return Not _IsUnsaved
         End Get
     End Property
 
@@ -210,14 +210,14 @@ Public Class Picture
     ''' Nothing and sets HasError.
     ''' </summary>
     Public Function Create_NewPicture(ByVal SourcePicturePath As String, Optional ByVal WidthLimit As Short = 325, Optional ByVal Heightlimit As Short = 210) As BitmapSource
-        Dim Path As String() = Split(SourcePicturePath, ".")
-        Dim ImgFileName As String = LCase(Path(UBound(Path)))
+        Dim NameParts As String() = Split(SourcePicturePath, ".")
+        Dim ImgFileExtension As String = LCase(NameParts(UBound(NameParts)))
         Dim file As FileStream = Nothing
         Dim dec As BitmapDecoder = Nothing
 
         Try
             file = New FileStream(SourcePicturePath, FileMode.Open, FileAccess.Read)
-            Select Case ImgFileName
+            Select Case ImgFileExtension
                 Case "jpg"
                     ' OnLoad decodes the whole image at construction, which is why the stream can
                     ' be closed right after.
@@ -261,7 +261,7 @@ Public Class Picture
             End If
 
             Pic = Nothing
-            _SaveState = True
+            _IsUnsaved = True
             Return _Picture
         Else
             _ErrorMessage = "Din Mediafilen """ & SourcePicturePath & """ kan inte läsas in."
@@ -386,7 +386,7 @@ Public Class Picture
 
         ' The new stride is output width * 4, matching the row-major order in which i filled
         ' PictureThumb.
-        ThumbPic = BitmapSource.Create(CInt((ThumbSelectionRect.Width) / Scale), CInt((ThumbSelectionRect.Height) / Scale), 96, 96, PixelFormats.Bgra32, Nothing, PictureThumb, CInt(ThumbSelectionRect.Width) / Scale * 4) '(4=8 bit R + 8 bit G + 8 bit B + 8 bit Alpha)
+        ThumbPic = BitmapSource.Create(CInt((ThumbSelectionRect.Width) / Scale), CInt((ThumbSelectionRect.Height) / Scale), 96, 96, PixelFormats.Bgra32, Nothing, PictureThumb, ThumbSelectionRect.Width / Scale * 4) '(4=8 bit R + 8 bit G + 8 bit B + 8 bit Alpha)
 
         Return ThumbPic
 
@@ -420,7 +420,7 @@ Public Class Picture
             e.Frames.Add(BitmapFrame.Create(_Picture))
             e.Save(str)
 
-            _SaveState = False
+            _IsUnsaved = False
             str.Close()
             Return True
         Catch
@@ -469,7 +469,7 @@ Public Class Picture
                     _Stream = New FileStream(TmpPictureFileName, FileMode.Open)
                     _Decoder = New JpegBitmapDecoder(_Stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
                     _Picture = New WriteableBitmap(_Decoder.Frames(0))
-                    _SaveState = False
+                    _IsUnsaved = False
                     _Stream.Close()
                     Dim f As FileInfo = New FileInfo(TmpPictureFileName)
                     ' Deleting works here because OnLoad has already read the file and the stream

@@ -2,11 +2,11 @@ Imports System.Windows
 
 Namespace Brick
 ''' <summary>
-''' Holds a start offset and a repeating list of row heights.
+''' Holds a start offset and a repeating list of brick lengths.
 ''' </summary>
 Public Class RowData
 
-    Private _RowHeights As List(Of Double)
+    Private _Cycle As List(Of Double)
     Private _StartDelta As Double
 
     Public Sub New(ByVal StartDelta As Double, ByVal Cycle As String)
@@ -14,15 +14,15 @@ Public Class RowData
         Dim Parts As String() = Split(Cycle, "|")
 
         _StartDelta = StartDelta
-        _RowHeights = New List(Of Double)
+        _Cycle = New List(Of Double)
 
         For Each Part As String In Parts
             Try
                 ' Each part is converted to Double implicitly. Parts that fail become 0.25, so
                 ' "1|x|2" gives 1, 0.25, 2.
-                _RowHeights.Add(Part)
+                _Cycle.Add(Part)
             Catch
-                _RowHeights.Add(0.25)
+                _Cycle.Add(0.25)
             End Try
         Next
 
@@ -43,10 +43,10 @@ Public Class RowData
     ''' </summary>
     Public Property Cycle() As List(Of Double)
         Get
-            Return _RowHeights
+            Return _Cycle
         End Get
         Set(ByVal value As List(Of Double))
-            _RowHeights = value
+            _Cycle = value
         End Set
     End Property
 

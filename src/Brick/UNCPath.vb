@@ -2,7 +2,7 @@ Imports System.IO.Directory
 Imports System.IO.File
 Namespace Brick
 Public Class UNCPath
-    Private Declare Function WNetGetConnection Lib "mpr.dll" Alias "WNetGetConnectionA" (ByVal p0 As String, ByVal p1 As String, ByRef p2 As Integer) As Integer
+    Private Declare Function WNetGetConnection Lib "mpr.dll" Alias "WNetGetConnectionA" (ByVal lpLocalName As String, ByVal lpRemoteName As String, ByRef lpnLength As Integer) As Integer
     Friend Shared Function GetNetworkName(ByVal e As String) As String
         Dim intP2 As Integer
         Dim intresult As Integer

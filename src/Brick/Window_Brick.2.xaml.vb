@@ -171,7 +171,7 @@ Partial Public Class Window_Brick
             SecStoneMemory.mylastArcType = CB_ArcType.SelectedItem.content
         End If
 
-        ' A hidden mirror option was cleared; the structure handler kept the user's choice.
+        ' A hidden mirror option is unchecked; the structure handler stored the user's choice when it hid it.
         If ChB_UseSecCol.Visibility = Visibility.Visible Then SecStoneMemory.mylastUse2Col = ChB_UseSecCol.IsChecked
         SecStoneMemory.mylastUseBorderStone = ChB_UseBorderStone.IsChecked
         SecStoneMemory.mylastModRow = ChB_SecRow.IsChecked
@@ -269,7 +269,7 @@ Partial Public Class Window_Brick
     ''' <summary>
     ''' Fires on left-button release over the border and loads into the Color1 slot.
     ''' </summary>
-    Private Sub OnImageSlot0MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Brd_ColTex.MouseLeftButtonUp
+    Private Sub OnImageSlot0MouseUp(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Brd_ColTex.MouseLeftButtonUp
         LoadColTexture(TextureSlot.Color1)
     End Sub
 
@@ -277,7 +277,7 @@ Partial Public Class Window_Brick
     ''' <summary>
     ''' Fires on left-button release over the border and loads into the Groove slot.
     ''' </summary>
-    Private Sub OnImageSlot1MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Brd_GrooveTex.MouseLeftButtonUp
+    Private Sub OnImageSlot1MouseUp(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Brd_GrooveTex.MouseLeftButtonUp
         LoadColTexture(TextureSlot.Groove)
     End Sub
 
@@ -285,7 +285,7 @@ Partial Public Class Window_Brick
     ''' Clearing the groove texture also resets the stone size limits and checks the stone height
     ''' and width boxes against them, not just the groove image.
     ''' </summary>
-    Private Sub ResetTextureInputs(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Btn_GrooveClear.Click
+    Private Sub ResetGrooveTexture(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Btn_GrooveClear.Click
 
         Img_GrooveTex.Source = Nothing
 
@@ -306,7 +306,7 @@ Partial Public Class Window_Brick
     ''' <summary>
     ''' Fires on left-button release over the border and loads into the Color2 slot.
     ''' </summary>
-    Private Sub OnImageSlot2MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Brd_ColTex2.MouseLeftButtonUp
+    Private Sub OnImageSlot2MouseUp(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Brd_ColTex2.MouseLeftButtonUp
         LoadColTexture(TextureSlot.Color2)
     End Sub
 

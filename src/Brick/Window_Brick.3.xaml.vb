@@ -25,14 +25,14 @@ Partial Public Class Window_Brick
         Texture2Path = ""
         Texture3Label.Content = ""
         Texture2Name = ""
-        Lbl_Coltex2Height.Content = "-"
-        Lbl_Coltex2Width.Content = "-"
+        Lbl_Coltex2Height.Content = Text_TexHeight
+        Lbl_Coltex2Width.Content = Text_TexWidth
         Call DoReset()
         Call RestrictText(TB_SHeight)
         Call RestrictText(TB_SWidth)
 
     End Sub
-    Private Sub OnPreviewMouseButton(ByVal e As Object, ByVal o As MouseButtonEventArgs) Handles Brd_ColTex3.MouseLeftButtonUp
+    Private Sub OnImageSlot3MouseUp(ByVal e As Object, ByVal o As MouseButtonEventArgs) Handles Brd_ColTex3.MouseLeftButtonUp
         Call LoadColTexture(TextureSlot.Color3)
     End Sub
     ''' <summary>
@@ -46,8 +46,8 @@ Partial Public Class Window_Brick
         _ColTex3 = ""
         Texture4Label.Content = ""
         Texture3Name = ""
-        Lbl_Coltex3Height.Content = "-"
-        Lbl_Coltex3Width.Content = "-"
+        Lbl_Coltex3Height.Content = Text_TexHeight
+        Lbl_Coltex3Width.Content = Text_TexWidth
         Call DoReset()
         Call RestrictText(TB_SHeight)
         Call RestrictText(TB_SWidth)
@@ -73,7 +73,7 @@ Partial Public Class Window_Brick
     ''' Each empty branch makes the save do nothing. It needs a bitmap, a selected cell holding an
     ''' Image, and a Tag that indexes Pictures.
     ''' </summary>
-    Private Sub SaveCurrentSetting(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_SaveTemplate.Click
+    Private Sub SaveTemplate(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_SaveTemplate.Click
 
         Dim added As Boolean = True
         If TargetBitmap Is Nothing Then
@@ -97,12 +97,12 @@ Partial Public Class Window_Brick
                             Dim N_TMPL As New Class_Setting_2
                             Dim projectpath = DataFolder + "Projects\"
                             Dim writepath_DI As New DirectoryInfo(projectpath)
-                            Dim writepath_FI As New FileInfo(file_2)
+                            Dim writepath_FI As New FileInfo(TemplatesFile)
                             Dim P_string As String = ""
                             Dim P_List As New List(Of String)()
                             Dim ProjectSaveDia As New Window_Input_TextName()
                             'Show Project add dialog
-                            'STEP 1. Get List of projects and scan
+                            'Get List of projects and scan
                             For Each SI As Class_Setting_2 In SettingList
                                 ' Names are wrapped in vbLf on both sides so InStr only matches a
                                 ' whole project name. Searching for "Wall" will not hit "Wall2".
@@ -155,7 +155,7 @@ Partial Public Class Window_Brick
 
                                 N_TMPL.HeightVariations = DefaultVariations
                                 N_TMPL.Project = ProjectSaveDia.Project
-                                If added = True Then
+                                If added Then
                                     N_TMPL.Name = ProjectSaveDia.PictureName
                                     SettingList.Add(N_TMPL)
                                 End If
@@ -166,33 +166,33 @@ Partial Public Class Window_Brick
                                 If templ_tmp = "" Then
                                     ' A new template leaves the list again, so no later save
                                     ' writes it without its PNG.
-                                    If added = True Then SettingList.Remove(N_TMPL)
+                                    If added Then SettingList.Remove(N_TMPL)
                                     MsgBox("Source file not present." & vbNewLine & "Save aborted.", MsgBoxStyle.Exclamation, "Saving Error")
                                 Else
-                                    Dim nful = New FileInfo(templ_tmp)
-                                    If nful.Exists Then
+                                    Dim templ_FI = New FileInfo(templ_tmp)
+                                    If templ_FI.Exists Then
                                         Try
 
                                             ' This overwrites any PNG already saved under this
                                             ' project and name.
-                                            nful.CopyTo(writepath_FI.FullName, True)
+                                            templ_FI.CopyTo(writepath_FI.FullName, True)
 
                                             ' The settings file is written only after the PNG copy
                                             ' succeeds. Pic.Setting is assigned at that point too,
                                             ' so a failed copy leaves both unchanged, and a new
                                             ' template leaves the list again.
-                                            SettingList.XMLSerialize(file_2)
+                                            SettingList.XMLSerialize(TemplatesFile)
                                             Lbl_TextureName.Content = N_TMPL.Name
                                             Pic.Setting = N_TMPL
 
                                         Catch ex As Exception
-                                            If added = True Then SettingList.Remove(N_TMPL)
+                                            If added Then SettingList.Remove(N_TMPL)
                                             MsgBox("Missing rights to write to file: " & writepath_FI.FullName & vbNewLine &
                                                    "Please check the file permissions or disable your Anti-Virus.",
                                                    MsgBoxStyle.Exclamation, "Saving Error")
                                         End Try
                                     End If
-                                    OPEN_TEXTURE()
+                                    DeleteTempImages()
                                 End If
 
                             End If
@@ -207,7 +207,7 @@ Partial Public Class Window_Brick
     Private Sub LoadPictures(ByVal e As Object, ByVal o As RoutedEventArgs) Handles Btn_OpenTemplate.Click
         Dim N_TMPL As New Class_Setting_2
         Dim OTMPL As New Window_OpenPFile()
-        Dim rd As New FileInfo(file_2)
+        Dim rd As New FileInfo(TemplatesFile)
         If rd.Exists Then
             ' The list is reloaded from disk on each open. A missing file gives an empty list, so
             ' no settings match.
@@ -302,7 +302,7 @@ Partial Public Class Window_Brick
                             MsgBox("Missing rights to write to file: " & _saveDialog.FileName & vbNewLine &
                                    "Please check the file permissions or disable your Anti-Virus.", MsgBoxStyle.Exclamation, "Saving Error")
                         End Try
-                        OPEN_TEXTURE()
+                        DeleteTempImages()
                     End If
                 End If
 
@@ -351,7 +351,7 @@ Partial Public Class Window_Brick
 
             End If
 
-            OPEN_TEXTURE()
+            DeleteTempImages()
 
             saver.Close()
             saver = Nothing
@@ -369,7 +369,7 @@ Partial Public Class Window_Brick
         ' and throws outside 0 to 255, so the slider range must stay inside that span.
         TextureBorder.Background = New SolidColorBrush(Color.FromArgb(255, CByte(Sldr_Bright.Value), CByte(Sldr_Bright.Value), CByte(Sldr_Bright.Value)))
     End Sub
-    Private Sub OnSourceMouseWheel(ByVal e As Object, ByVal o As MouseWheelEventArgs) Handles TB_TW.MouseWheel
+    Private Sub OnTargetWidthMouseWheel(ByVal e As Object, ByVal o As MouseWheelEventArgs) Handles TB_TW.MouseWheel
         GeneralMouseWheel(e, o)
     End Sub
 End Class

@@ -231,7 +231,7 @@ Partial Public Class Window_Brick
         AppState.RestrictText(sender)
         ' TextChanged may fire while the XAML is still loading, before TB_GH is assigned. Example:
         ' height 65 and gap 10 give 75.
-        If TB_GH Is Nothing = False Then AppState.StoneStepHeight = CDbl(TB_SHeight.Text) + CDbl(TB_GH.Text)
+        If TB_GH IsNot Nothing Then AppState.StoneStepHeight = CDbl(TB_SHeight.Text) + CDbl(TB_GH.Text)
     End Sub
 
     Private Sub ApplyStructureValues(sender As Object, e As TextChangedEventArgs) Handles TB_SWidth.TextChanged
@@ -245,7 +245,7 @@ Partial Public Class Window_Brick
 
         ' Take the width less three vertical gaps, split it four ways, and add one gap back.
         ' Example: width 100 and gap 4 give (100 - 12) / 4 + 4 = 26.
-        If TB_GV Is Nothing = False Then AppState.StoneStepWidth = (CDbl(TB_SWidth.Text) - 3 * CDbl(TB_GV.Text)) / 4 + CDbl(TB_GV.Text)
+        If TB_GV IsNot Nothing Then AppState.StoneStepWidth = (CDbl(TB_SWidth.Text) - 3 * CDbl(TB_GV.Text)) / 4 + CDbl(TB_GV.Text)
         AppState.Calculate_General()
         ' The outer radius is tied to the inner radius and width only for this structure type.
         If CB_Structure.SelectedItem.Tag.ToString = ConstructionType.CSTRUCT Then
@@ -294,7 +294,7 @@ Partial Public Class Window_Brick
     ''' <summary>
     ''' This is the counterpart of the rounding handler and shows Img_Fase when RB_Fase is checked.
     ''' </summary>
-    Private Sub RefreshEdgeImageAlt(sender As Object, e As RoutedEventArgs) Handles RB_Fase.Checked
+    Private Sub RefreshEdgeImageFase(sender As Object, e As RoutedEventArgs) Handles RB_Fase.Checked
         If AppState.MainWindow Is Nothing Then Exit Sub
         AppState.SwapImages(AppState.MainWindow.Img_Edge, Img_Fase)
     End Sub

@@ -164,23 +164,23 @@ Partial Public Class Window_Brick
         If AppState.PictureChanged = False Then Exit Sub
         If AppState.TargetBitmap Is Nothing Then Exit Sub
 
-        Dim sphA As New Picture(AppState.TargetBitmap)
-        sphA.Tex1 = AppState.Texture1
-        sphA.Tex2 = AppState.Texture2
-        sphA.Tex3 = AppState.Texture3
-        sphA.Tex4 = AppState.Texture4
-        sphA.TexSize = AppState.TextureSize
-        sphA.Scale = AppState._Scale
+        Dim NewPic As New Picture(AppState.TargetBitmap)
+        NewPic.Tex1 = AppState.Texture1
+        NewPic.Tex2 = AppState.Texture2
+        NewPic.Tex3 = AppState.Texture3
+        NewPic.Tex4 = AppState.Texture4
+        NewPic.TexSize = AppState.TextureSize
+        NewPic.Scale = AppState._Scale
         If AppState.DefaultVariations IsNot Nothing Then
             ' The new list takes its own copy of the Double values. Later changes to
             ' AppState.DefaultVariations do not alter a picture already in the stack.
-            sphA.RowHeights = New List(Of Double)
-            sphA.RowHeights.AddRange(AppState.DefaultVariations)
+            NewPic.RowHeights = New List(Of Double)
+            NewPic.RowHeights.AddRange(AppState.DefaultVariations)
         End If
-        sphA.Setting = AppState.FillSetting(Nothing)
-        sphA.Setting.HeightVariations = sphA.RowHeights
+        NewPic.Setting = AppState.FillSetting(Nothing)
+        NewPic.Setting.HeightVariations = NewPic.RowHeights
 
-        AppState.Pictures.Add(sphA)
+        AppState.Pictures.Add(NewPic)
         Lbl_TexCount.Content = AppState.Pictures.Count
         AppState.SetIndex()
         ' This takes the first cell of the panel after SetIndex. The panel must hold at least one
@@ -231,7 +231,7 @@ Partial Public Class Window_Brick
     Private Sub LoadBaseSetsOnChecked(sender As Object, e As RoutedEventArgs) Handles Chb_LoadBaseSets.Checked
         ' Checked and Unchecked both reload the base set, but not while AppState.SettingLoading is set.
         ' That stops setting the box during loading from starting another load.
-        If AppState.SettingLoading = True Then Exit Sub
+        If AppState.SettingLoading Then Exit Sub
         ' This guards against the event arriving before the field is assigned.
         If Chb_LoadBaseSets Is Nothing Then Exit Sub
         AppState.LoadBaseSet()
@@ -242,8 +242,8 @@ Partial Public Class Window_Brick
     ''' <summary>
     ''' This handles Unchecked and does the same work as the Checked handler above.
     ''' </summary>
-    Private Sub LoadBaseSetsOnCheck(sender As Object, e As RoutedEventArgs) Handles Chb_LoadBaseSets.Unchecked
-        If AppState.SettingLoading = True Then Exit Sub
+    Private Sub LoadBaseSetsOnUnchecked(sender As Object, e As RoutedEventArgs) Handles Chb_LoadBaseSets.Unchecked
+        If AppState.SettingLoading Then Exit Sub
         If Chb_LoadBaseSets Is Nothing Then Exit Sub
         AppState.LoadBaseSet()
     End Sub
@@ -273,16 +273,16 @@ Partial Public Class Window_Brick
         Dim sp As Image = AppState.SelectedCell.Child
         ' The Tag is used as the index into AppState.Pictures, matching the numbering that
         ' SetIndex assigns.
-        Dim sphA As Picture = AppState.Pictures(CInt(sp.Tag))
-        If sphA Is Nothing Then Exit Sub
+        Dim SelectedPic As Picture = AppState.Pictures(CInt(sp.Tag))
+        If SelectedPic Is Nothing Then Exit Sub
 
         ' The selection handler is called with Nothing for both sender and e, so it must not
         ' depend on either argument.
-        SelectPictureByTag(Nothing, Nothing)
+        LoadSelectedPictureSetting(Nothing, Nothing)
 
         ' The export dialog gets the stored picture plus the current shared images and texture
         ' sources. ShowDialog blocks until the dialog closes.
-        AppState.SetExportSetting = New Window_SettingExport(sphA, AppState.MainImage, AppState.TextureImage, AppState.Texture2Source, AppState.Texture3Source)
+        AppState.SetExportSetting = New Window_SettingExport(SelectedPic, AppState.MainImage, AppState.TextureImage, AppState.Texture2Source, AppState.Texture3Source)
         AppState.SetExportSetting.ShowDialog()
     End Sub
 

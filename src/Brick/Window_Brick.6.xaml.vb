@@ -11,7 +11,7 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(e, o)
     End Sub
 
-    Private Sub SelectPictureByTag(ByVal e As Object, ByVal o As System.Windows.RoutedEventArgs) Handles Btn_OtSetting.Click
+    Private Sub LoadSelectedPictureSetting(ByVal e As Object, ByVal o As System.Windows.RoutedEventArgs) Handles Btn_OtSetting.Click
         Dim c As Controls.Image
         Dim p As Picture
 
@@ -36,7 +36,7 @@ Partial Public Class Window_Brick
         ZoomImage(e, o)
     End Sub
 
-    Private Sub ZoomImageOnWheelPreview(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_ColTex.MouseWheel
+    Private Sub ZoomImageOnWheelColTex(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_ColTex.MouseWheel
         ZoomImage(e, o)
 
     End Sub
@@ -54,7 +54,7 @@ Partial Public Class Window_Brick
     ''' Changing the span recomputes the inner radius and both angles from pitch and span. The third
     ''' argument passed to Calculate is always 270.
     ''' </summary>
-    Private Sub OnPitchTextChanged(ByVal e As Object, ByVal o As System.Windows.Controls.TextChangedEventArgs) Handles TB_Span.TextChanged
+    Private Sub OnSpanTextChanged(ByVal e As Object, ByVal o As System.Windows.Controls.TextChangedEventArgs) Handles TB_Span.TextChanged
 
         If MainWindow Is Nothing Then Exit Sub
         ' Values are not recomputed while a setting loads, so the loaded radius and angles stay as
@@ -91,7 +91,7 @@ Partial Public Class Window_Brick
 
     End Sub
 
-    Private Sub OnSpanTextChanged(ByVal e As Object, ByVal o As System.Windows.Controls.TextChangedEventArgs) Handles TB_Pitch.TextChanged
+    Private Sub OnPitchTextChanged(ByVal e As Object, ByVal o As System.Windows.Controls.TextChangedEventArgs) Handles TB_Pitch.TextChanged
 
         If MainWindow Is Nothing Then Exit Sub
         If SettingLoading Then Exit Sub
@@ -218,7 +218,7 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(e, o)
     End Sub
 
-    Private Sub t406SHDrko(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles RB_Radius.ToolTipOpening
+    Private Sub RelayToolTipSeven(ByVal e As Object, ByVal o As System.Windows.Controls.ToolTipEventArgs) Handles RB_Radius.ToolTipOpening
         AppState.OnToolTipOpening(e, o)
     End Sub
 
@@ -226,7 +226,7 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(e, o)
     End Sub
 
-    Private Sub OnImageMouseButton(ByVal e As Object, ByVal o As System.Windows.Input.MouseButtonEventArgs) Handles Sld_StackCount.PreviewMouseUp
+    Private Sub OnStackCountMouseUp(ByVal e As Object, ByVal o As System.Windows.Input.MouseButtonEventArgs) Handles Sld_StackCount.PreviewMouseUp
 
     End Sub
 
@@ -240,7 +240,7 @@ Partial Public Class Window_Brick
     ''' </summary>
     Private Sub OnStackCountChanged(ByVal o As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles Sld_StackCount.ValueChanged
 
-        If Settingchanged = True Then Exit Sub
+        If Settingchanged Then Exit Sub
 
         ' Only a count below Pictures.Count asks for confirmation. Raising the count, or lowering
         ' it to a value still at or above Pictures.Count, is stored without a prompt.
@@ -252,7 +252,7 @@ Partial Public Class Window_Brick
                 ' The flag is raised around the reset so that the ValueChanged raised by restoring
                 ' Pictures.StackCount returns at once instead of asking again.
                 Settingchanged = True
-                Sld_StackCount.Value = CDbl(Pictures.StackCount)
+                Sld_StackCount.Value = Pictures.StackCount
                 Settingchanged = False
             Else
                 ' Once confirmed, the count is stored first so that ChangeEndStackNumbers works
@@ -267,7 +267,7 @@ Partial Public Class Window_Brick
             Pictures.StackCount = CShort(Sld_StackCount.Value)
         End If
 
-        Lbl_StackCount.Content = CStr(CInt(Pictures.StackCount)) & " Fäden"
+        Lbl_StackCount.Content = CStr(Pictures.StackCount) & " Fäden"
 
 
     End Sub

@@ -110,21 +110,21 @@ Partial Public Class Window_Brick
 
 #Region " Edges "
 
-    Private Sub cTS6Oenbs4(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_EdgeRandom.ToolTipOpening
+    Private Sub ForwardToolTipEdgeRandom(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_EdgeRandom.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
-    Private Sub ForwardToolTipLoaded(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_HeightRandom.ToolTipOpening
+    Private Sub ForwardToolTipHeightRandom(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_HeightRandom.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
-    Private Sub ForwardToolTipClosed(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_ERandom.ToolTipOpening
+    Private Sub ForwardToolTipERandom(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_ERandom.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
 #Region " Edges Height Random "
 
-    Private Sub ForwardToolTipChanged(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_HRandom.ToolTipOpening
+    Private Sub ForwardToolTipHRandom(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_HRandom.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 

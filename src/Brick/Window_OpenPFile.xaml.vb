@@ -66,10 +66,10 @@ Public Class Window_OpenPFile
         ' TV_Project.SelectedItem, not on the item that was clicked.
         FileMenu = New ContextMenu
         Dim mi As New MenuItem With {.Header = "Rename"}
-        AddHandler mi.Click, AddressOf FileSaveAsProject
+        AddHandler mi.Click, AddressOf FileRename
         FileMenu.Items.Add(mi)
         mi = New MenuItem With {.Header = "Delete file"}
-        AddHandler mi.Click, AddressOf FileDeleteProject
+        AddHandler mi.Click, AddressOf FileDelete
         FileMenu.Items.Add(mi)
 
         ProjectMenu = New ContextMenu
@@ -84,7 +84,7 @@ Public Class Window_OpenPFile
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Dim Projects As String = ""
-        Dim mm As Boolean = False
+        Dim found As Boolean = False
         For Each p As Class_Setting_2 In AppState.SettingList
             'Bez a bez duplikatov
             If InStr(Projects, vbTab & p.Project & vbTab) = 0 Then
@@ -124,14 +124,14 @@ Public Class Window_OpenPFile
             For Each tmp In Sel2.Items
                 If tmp.Tag IsNot Nothing Then
                     If tmp.Tag.Name = AppState.LastExportPath Then
-                        mm = True
+                        found = True
                         Exit For
                     End If
                 End If
             Next
             ' Without this flag, tmp would still hold the last child after an unmatched loop and
             ' would be selected wrongly.
-            If mm = True Then
+            If found Then
                 Sel2 = tmp
                 Sel2.IsSelected = True
                 Sel2.BringIntoView()
@@ -208,8 +208,8 @@ Public Class Window_OpenPFile
 
     End Sub
 
-    Private Sub ProjectExpanded(ByVal e As Object, ByVal o As RoutedEventArgs)
-        Dim ti As TreeViewItem = e
+    Private Sub ProjectExpanded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim ti As TreeViewItem = sender
         Dim tii As TreeViewItem
         Try
             ' A project with no children throws here, and nothing is loaded.
@@ -266,7 +266,7 @@ Public Class Window_OpenPFile
         Next
     End Sub
 
-    Private Sub FileSaveAsProject()
+    Private Sub FileRename()
         If TV_Project.SelectedItem Is Nothing Then Exit Sub
         If TypeOf (TV_Project.SelectedItem.Parent) Is TreeView Then Exit Sub
 
@@ -288,7 +288,7 @@ Public Class Window_OpenPFile
                     Exit For
                 End If
             Next
-            AppState.SettingList.XMLSerialize(AppState.file_2)
+            AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
             CType(tip.Parent, TreeViewItem).Items.Remove(tip)
         Else
             fn = InputBox("Set new name:", "Rename", ts2.Name)
@@ -320,7 +320,7 @@ Public Class Window_OpenPFile
                             Exit For
                         End If
                     Next
-                    AppState.SettingList.XMLSerialize(AppState.file_2)
+                    AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
                     Dim sp As StackPanel = tip.Header
                     Dim tbb As TextBlock = sp.Children(1)
                     tbb.Text = fn
@@ -331,7 +331,7 @@ Public Class Window_OpenPFile
 
     End Sub
 
-    Private Sub FileDeleteProject()
+    Private Sub FileDelete()
         If TV_Project.SelectedItem Is Nothing Then Exit Sub
         If TypeOf (TV_Project.SelectedItem.Parent) Is TreeView Then Exit Sub
         Dim ts As Boolean = False
@@ -348,7 +348,7 @@ Public Class Window_OpenPFile
                     Exit For
                 End If
             Next
-            AppState.SettingList.XMLSerialize(AppState.file_2)
+            AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
             CType(tip.Parent, TreeViewItem).Items.Remove(tip)
         Else
             If MsgBox("File '" & ts2.Name & "' will be deleted. Continue?", MsgBoxStyle.YesNo, "Delete file") = MsgBoxResult.Yes Then
@@ -366,7 +366,7 @@ Public Class Window_OpenPFile
                             Exit For
                         End If
                     Next
-                    AppState.SettingList.XMLSerialize(AppState.file_2)
+                    AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
                     CType(tip.Parent, TreeViewItem).Items.Remove(tip)
                 End If
             End If
@@ -399,7 +399,7 @@ Public Class Window_OpenPFile
                 End If
             Next
 
-            AppState.SettingList.XMLSerialize(AppState.file_2)
+            AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
             TV_Project.Items.Remove(tip)
         Else
             project_old = InputBox("Set new name:", "Rename", project_old)
@@ -421,7 +421,7 @@ Public Class Window_OpenPFile
                             ss.Project = project_old
                         End If
                     Next
-                    AppState.SettingList.XMLSerialize(AppState.file_2)
+                    AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
                     tip.Header = project_old
                 End If
             End If
@@ -451,7 +451,7 @@ Public Class Window_OpenPFile
                 End If
             Next
 
-            AppState.SettingList.XMLSerialize(AppState.file_2)
+            AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
             TV_Project.Items.Remove(tip)
         Else
 
@@ -474,7 +474,7 @@ Public Class Window_OpenPFile
                         End If
                     Next
 
-                    AppState.SettingList.XMLSerialize(AppState.file_2)
+                    AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
                     TV_Project.Items.Remove(tip)
                 End If
             End If

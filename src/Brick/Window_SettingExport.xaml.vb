@@ -91,14 +91,14 @@ Public Class Window_SettingExport
         Dim MyDirInfo As New IO.DirectoryInfo(AppState.DataFolder + "\Export")
         ' The timestamp is only used as the archive name when TB_Name is empty. Hyphens replace
         ' colons, which are not allowed in file names.
-        Dim Name As String = Format(Now, "yyyy-MM-dd HH-mm-ss")
+        Dim DefaultName As String = Format(Now, "yyyy-MM-dd HH-mm-ss")
         Dim i As Int16 = 0
         If Not MyDirInfo.Exists Then MyDirInfo.Create()
         Dim the_name As String = TB_Name.Text
-        If the_name = "" Then the_name = Name
+        If the_name = "" Then the_name = DefaultName
         ' The first line of the archive comment is the export name, followed by a carriage return
         ' and the user's comment.
-        MyZip.Comment = the_name + vbCr + TB_Comment.Text
+        MyZip.Comment = the_name + sys_Info_Separator_Arch + TB_Comment.Text
 
         ' fil the zip file, choose what we want in the zip file
         If ChB_Setting.IsChecked Then

@@ -133,7 +133,7 @@ Partial Public Class Window_SettingImport
 
             End If
 
-            AppState.SettingList.XMLSerialize(AppState.file_2)
+            AppState.SettingList.XMLSerialize(AppState.TemplatesFile)
 
         Else
 
@@ -277,10 +277,10 @@ Partial Public Class Window_SettingImport
                 ' Example: "\\srv\share\Brick" gives InitialDirectory "Brick" and UNCPath
                 ' "\\srv\share". A value without a separator leaves an empty array after ReDim, so
                 ' UNCPath becomes "".
-                Dim www() As String = Split(value, Sys_Info_Separator)
-                Me.sys_TargetPath_InitialDirectory = www(www.GetUpperBound(0))
-                ReDim Preserve www(www.GetUpperBound(0) - 1)
-                Me.sys_TargetPath_UNCPath = Join(www, Sys_Info_Separator)
+                Dim pathParts() As String = Split(value, Sys_Info_Separator)
+                Me.sys_TargetPath_InitialDirectory = pathParts(pathParts.GetUpperBound(0))
+                ReDim Preserve pathParts(pathParts.GetUpperBound(0) - 1)
+                Me.sys_TargetPath_UNCPath = Join(pathParts, Sys_Info_Separator)
 
             Else
 
@@ -518,10 +518,10 @@ Partial Public Class Window_SettingImport
             Me.tvi_Default.Header = bdr
             Me.TV_Dir.Items.Add(Me.tvi_Default)
 
-            AddHandler Me.tvi_Default.Expanded, AddressOf Restric_Browsing
+            AddHandler Me.tvi_Default.Expanded, AddressOf TreeViewItem_Expanded
 
             ' The placeholder child gives the drive an expander without reading its folders.
-            ' Restric_Browsing replaces it on first expansion.
+            ' TreeViewItem_Expanded replaces it on first expansion.
             tmptvi = New TreeViewItem
             tmptvi.Tag = sys_Info_TempItem
             Me.tvi_Default.Items.Add(tmptvi)
@@ -541,7 +541,7 @@ Partial Public Class Window_SettingImport
         Dim DirClass As New System.IO.DirectoryInfo(Path & Sys_Info_Separator)
         Dim DirInf As DirectoryInfo
         Dim a_DirClass() As DirectoryInfo
-        Dim AttrCount As New List(Of DirectoryInfo)
+        Dim SubDirs As New List(Of DirectoryInfo)
 
         Try
 
@@ -569,11 +569,11 @@ Partial Public Class Window_SettingImport
 
         End Try
 
-        AttrCount = New List(Of DirectoryInfo)(a_DirClass)
+        SubDirs = New List(Of DirectoryInfo)(a_DirClass)
 
-        AttrCount.Sort(AddressOf AppState.OrderByAsc_Func)
+        SubDirs.Sort(AddressOf AppState.OrderByAsc_Func)
 
-        For Each DirInf In AttrCount
+        For Each DirInf In SubDirs
 
             ''podminka testu
             If InStr(DirInf.Attributes.ToString, "System") = 0 And InStr(DirInf.Attributes.ToString, "Hidden") = 0 Then
@@ -583,7 +583,7 @@ Partial Public Class Window_SettingImport
                 itm.FontSize = 14
                 itm.FontFamily = CType(Me.FontFamilyConverter.ConvertFrom("Verdana"), FontFamily)
                 itm.Margin = New Thickness(-8, 2, 2, 0)
-                AddHandler itm.Expanded, AddressOf Restric_Browsing
+                AddHandler itm.Expanded, AddressOf TreeViewItem_Expanded
                 itm.Header = DirInf.Name
                 ' Tags chain the full path down from the root tag. Select_InitialPath and the
                 ' selection handler both rely on this.
@@ -630,7 +630,7 @@ Partial Public Class Window_SettingImport
     ''' child opens. An ancestor's first child is then a real folder, not the placeholder, so
     ''' nothing is reloaded.
     ''' </summary>
-    Private Sub Restric_Browsing(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub TreeViewItem_Expanded(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
         Dim tmp As TreeViewItem = CType(sender, TreeViewItem)
 
@@ -670,7 +670,7 @@ Partial Public Class Window_SettingImport
             ' the tag itself for a drive root.
             Me.sys_SelectedPath_UNCPath = CType(tmpTV_Selected_Item.Tag, String)
 
-            If TypeOf CType(tmpTV_Selected_Item.Header, Object) Is Border Then
+            If TypeOf tmpTV_Selected_Item.Header Is Border Then
 
                 Me.sys_SelectedPath_InitialDirectory = CType(tmpTV_Selected_Item.Tag, String)
 
@@ -778,7 +778,7 @@ Partial Public Class Window_SettingImport
 
         Me.TBl_SettState.Text = ""
 
-        If Me.LB_Name.SelectedItem Is Nothing = True Then
+        If Me.LB_Name.SelectedItem Is Nothing Then
 
             'Nop
 
@@ -992,7 +992,7 @@ Partial Public Class Window_SettingImport
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
-    Private Sub New_ToolTip(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Chb_Overwrite.ToolTipOpening
+    Private Sub Tooltip_Overwrite(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles Chb_Overwrite.ToolTipOpening
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
@@ -1000,7 +1000,7 @@ Partial Public Class Window_SettingImport
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
-    Private Sub Tooltip_ContextButt(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_Setting.ToolTipOpening
+    Private Sub Tooltip_Setting(ByVal sender As Object, ByVal e As System.Windows.Controls.ToolTipEventArgs) Handles RB_Setting.ToolTipOpening
         AppState.OnToolTipOpening(sender, e)
     End Sub
 
@@ -1010,7 +1010,7 @@ Partial Public Class Window_SettingImport
 
 #Region "SELECTED SETTING"
 
-    Private Sub CheckBox_SourceChecked_1(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Chb_Source.Unchecked
+    Private Sub CheckBox_SourceUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Chb_Source.Unchecked
 
         ' Chb_Source is connected before RB_BaseSetting, RB_Setting and RB_Project. When its state
         ' is set from the markup during InitializeComponent, these fields can still be Nothing.
@@ -1024,10 +1024,10 @@ Partial Public Class Window_SettingImport
 
     End Sub
 
-    Private Sub CheckBox_SourceChecked_2(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Chb_Source.Checked
+    Private Sub CheckBox_SourceChecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Chb_Source.Checked
 
         ' While the source option is ticked, no target radio button can be chosen. The Nothing
-        ' check is the same load-order guard as in CheckBox_SourceChecked_1.
+        ' check is the same load-order guard as in CheckBox_SourceUnchecked.
         If Me.RB_BaseSetting IsNot Nothing Then
 
             Me.RB_BaseSetting.IsEnabled = False
@@ -1076,7 +1076,7 @@ Partial Public Class Window_SettingImport
 
     End Sub
 
-    Private Sub CheckBox_SourceChecked_3(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles RB_Project.Unchecked
+    Private Sub RB_ProjectUnchecked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles RB_Project.Unchecked
 
         ' Same load-order guard as in RB_ProjectChecked.
         If Me.Lbl_Project IsNot Nothing Then
@@ -1090,7 +1090,7 @@ Partial Public Class Window_SettingImport
 
     Private Sub DeleteFunction()
 
-        If Me.LB_Name.SelectedItem Is Nothing = True Then
+        If Me.LB_Name.SelectedItem Is Nothing Then
 
             'Nop
 
@@ -1148,14 +1148,14 @@ Partial Public Class Window_SettingImport
 
         ' Walking from the last index down keeps the indices of unvisited items valid while
         ' checked ones are removed.
-        Dim hgt As Short = Me.LB_Name.Items.Count - 1
+        Dim index As Short = Me.LB_Name.Items.Count - 1
         Dim itm As ListBoxItem
         Dim spl As StackPanel
         Dim clb As CheckBox
 
-        While hgt >= 0
+        While index >= 0
 
-            itm = CType(Me.LB_Name.Items(hgt), ListBoxItem)
+            itm = CType(Me.LB_Name.Items(index), ListBoxItem)
             spl = CType(itm.Content, StackPanel)
             ' Each item is expected to hold a StackPanel whose first child is the selection
             ' CheckBox.
@@ -1188,13 +1188,13 @@ Partial Public Class Window_SettingImport
 
             End If
 
-            hgt -= 1
+            index -= 1
 
         End While
 
     End Sub
 
-    Private Sub Dividing(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles CB_Project.LostFocus
+    Private Sub CB_ProjectLostFocus(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles CB_Project.LostFocus
 
         sender.Text = AppState.Formate(CStr(sender.Text))
 

@@ -92,7 +92,7 @@ Partial Public Module AppState
     ''' Clears the temporary copies in DataFolder\Templates once they are used. A file still open
     ''' stays until the next call.
     ''' </summary>
-    Public Sub OPEN_TEXTURE()
+    Public Sub DeleteTempImages()
         DeleteFiles(DataFolder & "Templates", "*.png")
     End Sub
 
@@ -120,7 +120,7 @@ Partial Public Module AppState
     ''' The templates file: every saved template's setting, with its Project and Name. The image of
     ''' a template is DataFolder\Projects\&lt;Project&gt;\&lt;Name&gt;.bwp (PNG data).
     ''' </summary>
-    Public ReadOnly Property file_2 As String
+    Public ReadOnly Property TemplatesFile As String
         Get
             Return DataFolder & "Projects.xml"
         End Get
@@ -128,14 +128,14 @@ Partial Public Module AppState
 
     Private _SettingList As Brick.Class_Settings_2
     ''' <summary>
-    ''' The settings of the templates file, read from file_2 on first use (empty when there is no
+    ''' The settings of the templates file, read from TemplatesFile on first use (empty when there is no
     ''' file), so a save never writes over templates not yet read.
     ''' </summary>
     Public Property SettingList As Brick.Class_Settings_2
         Get
             If _SettingList Is Nothing Then
-                If System.IO.File.Exists(file_2) Then
-                    _SettingList = Brick.Class_Settings_2.XMLDeserialize(file_2)
+                If System.IO.File.Exists(TemplatesFile) Then
+                    _SettingList = Brick.Class_Settings_2.XMLDeserialize(TemplatesFile)
                 Else
                     _SettingList = New Brick.Class_Settings_2()
                 End If

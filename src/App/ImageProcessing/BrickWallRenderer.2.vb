@@ -14,7 +14,7 @@ Partial Module BrickWallRenderer
 ''' a 4 px gap, then the inner-radius row. When a texture is smaller than a block, it shows a
 ''' warning and returns False before anything is copied to the target; else it returns True.
 ''' </summary>
-Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, startAngle As Double, endAngle As Double, stepAngle As Double, spanAngle As Double, brickHeight As Short, brickWidth As Short, outerJoint As Double, innerJoint As Double, mortarWidth As Short, bevelSize As Double, itemHeight As Double, item As Brick.Class_StructDefinition, bevelDepth As Double, Optional innerSplitAngle As Double = 0, Optional outerSplitAngle As Double = 0) As Boolean
+Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, startAngle As Double, endAngle As Double, stepAngle As Double, spanAngle As Double, brickHeight As Short, brickWidth As Short, outerJoint As Double, innerJoint As Double, mortarWidth As Short, bevelSize As Double, contourWidth As Double, definition As Brick.Class_StructDefinition, bedJoint As Double, Optional innerSplitAngle As Double = 0, Optional outerSplitAngle As Double = 0) As Boolean
         Dim innerFullWidth, outerFullWidth As Short
         Dim innerStep, outerStep As Double
         Dim innerWidth, outerWidth As Short
@@ -29,7 +29,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
         Dim rotation As RotateTransform
         Dim cropRect As Int32Rect
         Dim angle, posX, closingWidth As Double
-        Dim drawOptionA, drawOptionB As Boolean
+        Dim drawLeft, drawRight As Boolean
         Dim smooth As Boolean = MainWindow.Chb_DrawSmooth.IsChecked
         Dim rnd As New Random
 
@@ -92,15 +92,15 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
             Dim topFigure As New PathFigure
             topFigure.StartPoint = New Point(0, 0)
             Dim topRight As Point
-            topRight = New Point(outerWidth * 1, 0)
+            topRight = New Point(outerWidth, 0)
             segment = New LineSegment(topRight, False)
             topFigure.Segments.Add(segment)
             Dim bottomRight As Point
-            bottomRight = New Point(outerWidth * 1, brickHeight * 1)
+            bottomRight = New Point(outerWidth, brickHeight)
             segment = New LineSegment(bottomRight, False)
             topFigure.Segments.Add(segment)
             Dim bottomLeft As Point
-            bottomLeft = New Point(0, brickHeight * 1)
+            bottomLeft = New Point(0, brickHeight)
             segment = New LineSegment(bottomLeft, False)
             topFigure.Segments.Add(segment)
             topFigure.IsFilled = True
@@ -171,12 +171,12 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
             ' blocks are drawn full height. All other blocks are drawn as two stacked halves with
             ' mortar between them.
             If MainWindow.Chb_ArcBound.IsChecked And brickCount Mod 2 = 0 Or MainWindow.RB_Stone.IsChecked Then
-                dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, 0, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
+                dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, 0, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
             Else
                 ' Each half is (brickHeight - mortarWidth) / 2 high. For example, with brickHeight
                 ' 40 and mortar 4, the halves are 18 high, the lower one starts at y = 22 and ends
                 ' at 40.
-                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, 0, shade, False, False, smooth, True, False, smooth, 0, 0, False, False, True, False)
+                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, 0, shade, False, False, smooth, True, False, smooth, 0, 0, False, False, True, False)
 
                 ' The lower half gets a fresh crop, so it does not repeat the upper half's
                 ' texture. It has the same size as the crop checked above, so no second check is
@@ -189,7 +189,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                     brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
                 End If
 
-                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth, shade, False, False, smooth, False, True, smooth, 0, 0, False, False, True, False)
+                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth, shade, False, False, smooth, False, True, smooth, 0, 0, False, False, True, False)
             End If
 
             posX += outerStep
@@ -219,7 +219,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                 brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
             End If
 
-            dc = DrawWall(closingWidth + outerJoint, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - outerJoint, 0, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
+            dc = DrawWall(closingWidth + outerJoint, brickHeight, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - outerJoint, 0, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
             ' Moves past the closing block, its joint and one mortar width. Adding 0.5 before
             ' Round pushes a fractional gap up. For example, a joint of 2.3 plus mortar 3 gives
             ' 5.8, which rounds to 6.
@@ -262,9 +262,9 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                 End If
 
                 If MainWindow.Chb_ArcBound.IsChecked And brickCount Mod 2 = 0 Or MainWindow.RB_Stone.IsChecked Then
-                    dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, 0, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
+                    dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, 0, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
                 Else
-                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, 0, shade, False, False, smooth, True, False, smooth, 0, 0, False, False, True, False)
+                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, 0, shade, False, False, smooth, True, False, smooth, 0, 0, False, False, True, False)
 
                     If Not Texture2Source Is Nothing And brickCount Mod 2 = 0 Then
                         cropRect = New Int32Rect(rnd.Next(Texture2Source.PixelWidth - (brickWidth + extraWidth)), rnd.Next(Texture2Source.PixelHeight - brickHeight), brickWidth + extraWidth, brickHeight)
@@ -274,7 +274,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                         brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
                     End If
 
-                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth, shade, False, False, smooth, False, True, smooth, 0, 0, False, False, True, False)
+                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth, shade, False, False, smooth, False, True, smooth, 0, 0, False, False, True, False)
                 End If
 
                 posX += outerStep
@@ -352,9 +352,9 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
 
             If MainWindow.Chb_ArcBound.IsChecked And brickCount Mod 2 = 0 Or MainWindow.RB_Stone.IsChecked Then
                 ' Inner-row blocks are drawn at y = brickHeight + 4, in the lower band.
-                dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, brickHeight + 4, shade, False, False, False, True, True, True, 0, 0, False, False, True, False)
+                dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, brickHeight + 4, shade, False, False, False, True, True, True, 0, 0, False, False, True, False)
             Else
-                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, brickHeight + 4, shade, False, False, True, True, False, True, 0, 0, False, False, True, False)
+                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, brickHeight + 4, shade, False, False, True, True, False, True, 0, 0, False, False, True, False)
 
                 If Not Texture2Source Is Nothing And brickCount Mod 2 = 0 Then
                     cropRect = New Int32Rect(rnd.Next(Texture2Source.PixelWidth - (brickWidth + extraWidth)), rnd.Next(Texture2Source.PixelHeight - brickHeight), brickWidth + extraWidth, brickHeight)
@@ -364,7 +364,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                     brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
                 End If
 
-                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth + brickHeight + 4, shade, False, False, True, False, True, True, 0, 0, False, False, True, False)
+                dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth + brickHeight + 4, shade, False, False, True, False, True, True, 0, 0, False, False, True, False)
             End If
 
             posX += innerStep
@@ -392,7 +392,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                 brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
             End If
 
-            dc = DrawWall(closingWidth + innerJoint, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - innerJoint, brickHeight + 4, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
+            dc = DrawWall(closingWidth + innerJoint, brickHeight, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - innerJoint, brickHeight + 4, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
             posX += closingWidth + Round(Max(innerJoint, 0) + mortarWidth + 0.5)
             angle = 360 - spanAngle + (AngleOffset - 180)
 
@@ -427,9 +427,9 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                 End If
 
                 If MainWindow.Chb_ArcBound.IsChecked And brickCount Mod 2 = 0 Or MainWindow.RB_Stone.IsChecked Then
-                    dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, brickHeight + 4, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
+                    dc = DrawWall(brickWidth + extraWidth, brickHeight, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, brickHeight + 4, shade, False, False, smooth, True, True, smooth, 0, 0, False, False, True, False)
                 Else
-                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, brickHeight + 4, shade, False, False, smooth, True, False, smooth, 0, 0, False, False, True, False)
+                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, brickHeight + 4, shade, False, False, smooth, True, False, smooth, 0, 0, False, False, True, False)
 
                     If Not Texture2Source Is Nothing And brickCount Mod 2 = 0 Then
                         cropRect = New Int32Rect(rnd.Next(Texture2Source.PixelWidth - (brickWidth + extraWidth)), rnd.Next(Texture2Source.PixelHeight - brickHeight), brickWidth + extraWidth, brickHeight)
@@ -439,7 +439,7 @@ Private Function RenderTilePattern(innerRadius As Short, outerRadius As Short, s
                         brickBrush = New ImageBrush(New CroppedBitmap(TextureImage, cropRect))
                     End If
 
-                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bevelDepth, dc, brickBrush, itemHeight, drawOptionA, drawOptionB, item.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth + brickHeight + 4, shade, False, False, smooth, False, True, smooth, 0, 0, False, False, True, False)
+                    dc = DrawWall(brickWidth + extraWidth, (brickHeight - mortarWidth) / 2, bevelSize, bedJoint, dc, brickBrush, contourWidth, drawLeft, drawRight, definition.Name, posX - shift, (brickHeight - mortarWidth) / 2 + mortarWidth + brickHeight + 4, shade, False, False, smooth, False, True, smooth, 0, 0, False, False, True, False)
 
                 End If
 

@@ -106,8 +106,8 @@ l_Return:
         Dim difference As Double
         Dim lightMinimum As Double = 0.3
         Dim shadowMinimum As Double = 0.4
-        If lightAngle > 180 Then lightAngle -= 360 Else lightAngle = lightAngle
-        If angle > 180 Then angle -= 360 Else angle = angle
+        If lightAngle > 180 Then lightAngle -= 360
+        If angle > 180 Then angle -= 360
         difference = angle - lightAngle
         difference = System.Math.Abs(difference)
         ' The difference is folded into 0 to 180, so opposite directions weigh the same.

@@ -21,7 +21,7 @@ Partial Module BrickWallRenderer
                            ByVal ContourWidth As Double,
                            ByVal DrawL As Boolean,
                            ByVal DrawR As Boolean,
-                           ByVal Back As String,
+                           ByVal DefinitionName As String,
                            Optional ByVal dX As Double = 0.0,
                            Optional ByVal dY As Double = 0.0,
                            Optional ByVal Angle As Double = 180,
@@ -59,7 +59,7 @@ Partial Module BrickWallRenderer
     Dim EndH As Int16 = CShort(Math.Round(BrickHeight + BedJoint))
 
     Dim AddL As Double = BedJoint / 2
-    Dim Ilum2 As Double = ContourWidth / 2
+    Dim HalfContour As Double = ContourWidth / 2
 
     EdgeOnTL = False
     EdgeOnTR = False
@@ -267,7 +267,7 @@ Partial Module BrickWallRenderer
     ' top of it.
     DrawingContext.DrawGeometry(VBrush, Nothing, BrickStackGeometry)
 
-    Dim Penumbra As Int16 = CShort(AppState.MainWindow.Sld_Ilum.Value)
+    Dim Illumination As Int16 = CShort(AppState.MainWindow.Sld_Ilum.Value)
 
     ' These eight points must match the outline vertices above, because the contour strokes are
     ' drawn along them.
@@ -336,17 +336,17 @@ Partial Module BrickWallRenderer
     ' --------------------------------------------------------------------------------------------------------
     ' Setup dels generadors de patrons dels contours de tots els corners de la peça
     ' --------------------------------------------------------------------------------------------------------
-    Dim Cutting_Left As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 225), Penumbra, ContourWidth, ContourL, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_Left As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 225), Illumination, ContourWidth, ContourL, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
     ' The eight pens face directions 45 degrees apart, going clockwise from the left edge at 225
     ' to the bottom-left corner at 180. Each direction is combined with Angle through
     ' NormalizeAngle. Each corner takes the contour flag of the edge before it.
-    Dim Cutting_TL As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 270), Penumbra, ContourWidth, ContourL, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
-    Dim Cutting_Top As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 315), Penumbra, ContourWidth, ContourT, False, Apparellment, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
-    Dim Cutting_TR As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 0), Penumbra, ContourWidth, ContourT, False, Apparellment, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
-    Dim Cutting_Right As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 45), Penumbra, ContourWidth, ContourR, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
-    Dim Cutting_BR As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 90), Penumbra, ContourWidth, ContourR, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
-    Dim Cutting_Bottom As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 135), Penumbra, ContourWidth, ContourB, Apparellment, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
-    Dim Cutting_BL As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 180), Penumbra, ContourWidth, ContourB, Apparellment, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_TL As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 270), Illumination, ContourWidth, ContourL, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_Top As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 315), Illumination, ContourWidth, ContourT, False, Apparellment, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_TR As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 0), Illumination, ContourWidth, ContourT, False, Apparellment, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_Right As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 45), Illumination, ContourWidth, ContourR, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_BR As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 90), Illumination, ContourWidth, ContourR, False, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_Bottom As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 135), Illumination, ContourWidth, ContourB, Apparellment, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
+    Dim Cutting_BL As Class_ContourPen = CreateContourPen(NormalizeAngle(Angle, 180), Illumination, ContourWidth, ContourB, Apparellment, False, CBool(AppState.MainWindow.ChB_VariateContour.IsChecked))
 
 
     ' --------------------------------------------------------------------------------------------------------
@@ -365,32 +365,32 @@ Partial Module BrickWallRenderer
     ' width to keep the whole line inside the brick. ContourWidth 4 moves it by 2, so the line
     ' covers 0 to 4 from the edge.
     If Cutting_Left.Contour = ContourType.Light Then
-      DrawLB = New Point(LB.X + Ilum2, LB.Y)
-      DrawLT = New Point(LT.X + Ilum2, LT.Y)
+      DrawLB = New Point(LB.X + HalfContour, LB.Y)
+      DrawLT = New Point(LT.X + HalfContour, LT.Y)
     Else
       DrawLB = LB
       DrawLT = LT
     End If
 
     If Cutting_Top.Contour = ContourType.Light Then
-      DrawTL = New Point(TL.X, TL.Y + Ilum2)
-      DrawTR = New Point(TR.X, TR.Y + Ilum2)
+      DrawTL = New Point(TL.X, TL.Y + HalfContour)
+      DrawTR = New Point(TR.X, TR.Y + HalfContour)
     Else
       DrawTL = TL
       DrawTR = TR
     End If
 
     If Cutting_Right.Contour = ContourType.Light Then
-      DrawRT = New Point(RT.X - Ilum2, RT.Y)
-      DrawRB = New Point(RB.X - Ilum2, RB.Y)
+      DrawRT = New Point(RT.X - HalfContour, RT.Y)
+      DrawRB = New Point(RB.X - HalfContour, RB.Y)
     Else
       DrawRT = RT
       DrawRB = RB
     End If
 
     If Cutting_Bottom.Contour = ContourType.Light Then
-      DrawBR = New Point(BR.X, BR.Y - Ilum2)
-      DrawBL = New Point(BL.X, BL.Y - Ilum2)
+      DrawBR = New Point(BR.X, BR.Y - HalfContour)
+      DrawBL = New Point(BL.X, BL.Y - HalfContour)
     Else
       DrawBR = BR
       DrawBL = BL
@@ -398,7 +398,7 @@ Partial Module BrickWallRenderer
 
 
     ' Arc sizes come from the displaced endpoints, so a corner between a lit edge and an unlit
-    ' edge becomes elliptical. With RadiusTL 10, Ilum2 2 and only the left edge lit, the size is 8
+    ' edge becomes elliptical. With RadiusTL 10, HalfContour 2 and only the left edge lit, the size is 8
     ' by 10.
     Dim CornerTL As New Size(Math.Abs(DrawLT.X - DrawTL.X), Math.Abs(DrawLT.Y - DrawTL.Y))
     Dim CornerTR As New Size(Math.Abs(DrawTR.X - DrawRT.X), Math.Abs(DrawTR.Y - DrawRT.Y))
@@ -423,9 +423,9 @@ Partial Module BrickWallRenderer
       BrickStack.StartPoint = DrawLT
 
       If RoundTL Then
-        ' On each lit side the corner extent shrinks by Ilum2. When either extent drops below half
+        ' On each lit side the corner extent shrinks by HalfContour. When either extent drops below half
         ' the radius, a straight line in the corner's own pen replaces the arc. For example, a
-        ' radius of 6 with ContourWidth 8 gives Ilum2 4 and an extent of 2, which is below 3.
+        ' radius of 6 with ContourWidth 8 gives HalfContour 4 and an extent of 2, which is below 3.
         If (CornerTL.Width < (RadiusTL / 2)) Or (CornerTL.Height < (RadiusTL / 2)) Then
 
           BrickStack.Segments.Add(New Media.LineSegment(DrawTL, True))

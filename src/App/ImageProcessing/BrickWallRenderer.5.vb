@@ -9,10 +9,10 @@ Partial Friend Module BrickWallRenderer
 
     ''' <summary>
     ''' Picks Texture2Source or TextureImage for one stone. VB's And evaluates every operand, so a
-    ''' zero randommodulo throws even when an earlier test is False. SecStoneGap must also be
+    ''' zero SecRowGap throws even when an earlier test is False. SecStoneGap must also be
     ''' nonzero wherever ChB_SecStone is the active mode.
     ''' </summary>
-    Private Function ChooseStoneImage(ColNum As Short, RowNum As Short, Correction As Short, odd As Boolean, randommodulo As Short, SecStoneGap As Short) As WriteableBitmap
+    Private Function ChooseStoneImage(RowNum As Short, StoneNum As Short, Correction As Short, IsBorderStone As Boolean, SecRowGap As Short, SecStoneGap As Short) As WriteableBitmap
 
         Dim Temp As WriteableBitmap = AppState.TextureImage
         ' CShort rounds the slider value. Below 5, the random branches never pick the secondary
@@ -33,9 +33,9 @@ Partial Friend Module BrickWallRenderer
                         ' 4 percent; for example, Chance 30 accepts 26 of the 100 values.
                         RanVar = CShort(_random.Next(100))
 
-                        ' A positive _forceCount lets every column qualify, not only multiples of
-                        ' randommodulo.
-                        If RanVar <= Chance And RanVar >= 5 And ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) Then
+                        ' A positive _forceCount lets every row qualify, not only multiples of
+                        ' SecRowGap.
+                        If RanVar <= Chance And RanVar >= 5 And ((RowNum Mod SecRowGap = 0) Or (_forceCount > 0)) Then
 
                             Temp = AppState.Texture2Source
 
@@ -47,9 +47,9 @@ Partial Friend Module BrickWallRenderer
 
                     ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
 
-                        ' Correction shifts which rows match. With SecStoneGap 3 and Correction 1,
-                        ' rows 2, 5 and 8 qualify.
-                        If ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) And (((RowNum + Correction) Mod SecStoneGap) = 0) Then
+                        ' Correction shifts which stones match. With SecStoneGap 3 and Correction 1,
+                        ' stones 2, 5 and 8 qualify.
+                        If ((RowNum Mod SecRowGap = 0) Or (_forceCount > 0)) And (((StoneNum + Correction) Mod SecStoneGap) = 0) Then
 
                             Temp = AppState.Texture2Source
 
@@ -61,7 +61,7 @@ Partial Friend Module BrickWallRenderer
 
                     Else
 
-                        If (ColNum Mod randommodulo = 0) Or (_forceCount > 0) Then
+                        If (RowNum Mod SecRowGap = 0) Or (_forceCount > 0) Then
 
                             Temp = AppState.Texture2Source
 
@@ -92,7 +92,7 @@ Partial Friend Module BrickWallRenderer
                     ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
 
                         ' Unlike the secondary-row branches, Correction is not added here.
-                        If (RowNum Mod SecStoneGap = 0) Then
+                        If (StoneNum Mod SecStoneGap = 0) Then
 
                             Temp = AppState.Texture2Source
 
@@ -104,8 +104,8 @@ Partial Friend Module BrickWallRenderer
 
                     Else
 
-                        ' With border stones on and no other mode, odd alone decides.
-                        If odd Then
+                        ' With border stones on and no other mode, IsBorderStone alone decides.
+                        If IsBorderStone Then
 
                             Temp = AppState.Texture2Source
 
@@ -121,14 +121,14 @@ Partial Friend Module BrickWallRenderer
 
             Else
 
-                ' Without border stones, odd positions always get the main image.
+                ' Without border stones, start and end stones always get the main image.
                 If AppState.MainWindow.ChB_SecRow.IsChecked = True Then
 
                     If AppState.MainWindow.ChB_Random.IsChecked = True Then
 
                         RanVar = CShort(_random.Next(100))
 
-                        If RanVar <= Chance And RanVar >= 5 And odd = False And ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) Then
+                        If RanVar <= Chance And RanVar >= 5 And Not IsBorderStone And ((RowNum Mod SecRowGap = 0) Or (_forceCount > 0)) Then
 
                             Temp = AppState.Texture2Source
 
@@ -140,7 +140,7 @@ Partial Friend Module BrickWallRenderer
 
                     ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
 
-                        If ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) And odd = False And (((RowNum + Correction) Mod SecStoneGap) = 0) Then
+                        If ((RowNum Mod SecRowGap = 0) Or (_forceCount > 0)) And Not IsBorderStone And (((StoneNum + Correction) Mod SecStoneGap) = 0) Then
 
                             Temp = AppState.Texture2Source
 
@@ -152,7 +152,7 @@ Partial Friend Module BrickWallRenderer
 
                     Else
 
-                        If ((ColNum Mod randommodulo = 0) Or (_forceCount > 0)) And odd = False Then
+                        If ((RowNum Mod SecRowGap = 0) Or (_forceCount > 0)) And Not IsBorderStone Then
 
                             Temp = AppState.Texture2Source
 
@@ -170,7 +170,7 @@ Partial Friend Module BrickWallRenderer
 
                         RanVar = CShort(_random.Next(100))
 
-                        If RanVar <= Chance And RanVar >= 5 And odd = False Then
+                        If RanVar <= Chance And RanVar >= 5 And Not IsBorderStone Then
 
                             Temp = AppState.Texture2Source
 
@@ -182,7 +182,7 @@ Partial Friend Module BrickWallRenderer
 
                     ElseIf AppState.MainWindow.ChB_SecStone.IsChecked = True Then
 
-                        If (RowNum Mod SecStoneGap = 0) And odd = False Then
+                        If (StoneNum Mod SecStoneGap = 0) And Not IsBorderStone Then
 
                             Temp = AppState.Texture2Source
 

@@ -52,7 +52,6 @@ Partial Module BrickWallRenderer
         Dim rotation As RotateTransform
         Dim currentTime As Date
 
-        Dim drawSmooth As Boolean
         Dim innerRadius, outerRadius, outerEdge, startAngle, endAngle, midRadius, arcAngle As Double
         Dim angleByInner, angleByMid, stepAngle, chord, wedgeOuter, wedgeInner As Double
         Dim arcStoneCount As Short
@@ -666,7 +665,7 @@ Partial Module BrickWallRenderer
                         ' And binds tighter than Or. The loop always picks at least once
                         ' (heightPicked starts False), and it picks again while the result repeats
                         ' the previous row's height, unless that height is the plain brick height.
-                        Do While rowHeight = lastRowHeight And rowHeight <> brickHeight Or heightPicked = False
+                        Do While rowHeight = lastRowHeight And rowHeight <> brickHeight Or Not heightPicked
                             Select Case heightRandom.Next(1, 10)
                                 Case 1
                                     rowHeight = CShort(0.6 * brickHeight)
@@ -697,7 +696,7 @@ Partial Module BrickWallRenderer
                         ' joint unless the closure is Symetric or TileAble. With posY 70,
                         ' brickHeight 50, jointHeight 10 and a pick of 70, the row becomes 60, or
                         ' 50 for other closures.
-                        If posY - (rowHeight + jointHeight) <= 0 And (rowHeight > 0.6 * brickHeight Or lastRowReached = True) Then
+                        If posY - (rowHeight + jointHeight) <= 0 And (rowHeight > 0.6 * brickHeight Or lastRowReached) Then
                             If posY >= (0.6 * brickHeight) + jointHeight Then
                                 rowHeight = CShort(posY - jointHeight)
                                 If Not (AppState.Runs.Closure = Class_StructureRuns.WallClosure.Symetric Or AppState.Runs.Closure = Class_StructureRuns.WallClosure.TileAble) Then
@@ -738,7 +737,6 @@ Partial Module BrickWallRenderer
             ' In arch mode the parameters come from the window's text boxes and check boxes. CDbl
             ' has no fallback here, so non-numeric radius or angle text throws
             ' InvalidCastException.
-            drawSmooth = CBool(AppState.MainWindow.Chb_DrawSmooth.IsChecked)
 
             innerRadius = CDbl(AppState.MainWindow.TB_InnerRad.Text) * AppState.MainWindow.Sld_Scale.Value
             outerRadius = CDbl(AppState.MainWindow.TB_OuterRad.Text) * AppState.MainWindow.Sld_Scale.Value
@@ -1038,7 +1036,7 @@ Partial Module BrickWallRenderer
                         angle = angle + stepAngle
                     Loop
 
-                    ' Arches up to 180° are cut down to the rectangle SizeCalculator returns, and
+                    ' Arches up to 180° are cut down to the rectangle _Loom.CalculateSize returns, and
                     ' the target is replaced by a new bitmap of that size.
                     If arcAngle <= 180 Then
                         trimRect = AppState._Loom.CalculateSize(CShort(wallWidth), CShort(wallHeight), CShort(outerEdge - innerRadius), AppState.MainWindow.Sld_Scale.Value, -1, 0, 270, CShort(arcAngle))
