@@ -6,10 +6,10 @@ Namespace AppServices
     <HideModuleName()>
     Friend Module MyServices
 
-        Private _computerHolder As New GeneratedTemplates.GeneratedHelpers.ThreadLocalHolder(Of Microsoft.VisualBasic.Devices.Computer)()
-        Private _userHolder As New GeneratedTemplates.GeneratedHelpers.ThreadLocalHolder(Of Microsoft.VisualBasic.ApplicationServices.User)()
-        Private _windowsHolder As New GeneratedTemplates.GeneratedHelpers.ThreadLocalHolder(Of WindowCollection)()
-        Private _logHolder As New GeneratedTemplates.GeneratedHelpers.ThreadLocalHolder(Of Microsoft.VisualBasic.Logging.Log)()
+        Private _computerHolder As New Global.My.MyProject.ThreadSafeObjectProvider(Of Microsoft.VisualBasic.Devices.Computer)()
+        Private _userHolder As New Global.My.MyProject.ThreadSafeObjectProvider(Of Microsoft.VisualBasic.ApplicationServices.User)()
+        Private _windowsHolder As New Global.My.MyProject.ThreadSafeObjectProvider(Of WindowCollection)()
+        Private _logHolder As New Global.My.MyProject.ThreadSafeObjectProvider(Of Microsoft.VisualBasic.Logging.Log)()
 
         ''' <summary>
         ''' CType throws InvalidCastException if the running application is not Brick.Application.
@@ -20,20 +20,20 @@ Namespace AppServices
         End Function
 
         Friend Function GetComputer() As Microsoft.VisualBasic.Devices.Computer
-            Return _computerHolder.GetOrCreate()
+            Return _computerHolder.GetInstance
         End Function
 
         Friend Function GetUser() As Microsoft.VisualBasic.ApplicationServices.User
-            Return _userHolder.GetOrCreate()
+            Return _userHolder.GetInstance
         End Function
 
         Friend Function GetLog() As Microsoft.VisualBasic.Logging.Log
-            Return _logHolder.GetOrCreate()
+            Return _logHolder.GetInstance
         End Function
 
         <DebuggerHidden()>
         Friend Function GetWindows() As WindowCollection
-            Return _windowsHolder.GetOrCreate()
+            Return _windowsHolder.GetInstance
         End Function
 
         ''' <summary>
