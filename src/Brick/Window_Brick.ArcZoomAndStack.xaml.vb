@@ -69,11 +69,11 @@ Partial Public Class Window_Brick
         ' Both fields are needed for Calculate, so the handler stops while the other one is empty.
         If TB_Pitch.Text = "" Then Exit Sub
 
-        _Loom.Calculate(CInt(TB_Pitch.Text), CInt(TB_Span.Text), 270)
-        TB_InnerRad.Text = CStr(CInt(_Loom.Radius))
+        _ArcSegmentCalc.Calculate(CInt(TB_Pitch.Text), CInt(TB_Span.Text), 270)
+        TB_InnerRad.Text = CStr(CInt(_ArcSegmentCalc.Radius))
         RefreshOuterRadiusText(Nothing, Nothing)
-        TB_StartAngle.Text = CStr(CInt(_Loom.StartAngle))
-        TB_EndAngle.Text = CStr(CInt(_Loom.EndAngle))
+        TB_StartAngle.Text = CStr(CInt(_ArcSegmentCalc.StartAngle))
+        TB_EndAngle.Text = CStr(CInt(_ArcSegmentCalc.EndAngle))
 
     End Sub
 
@@ -101,11 +101,11 @@ Partial Public Class Window_Brick
 
         If TB_Span.Text = "" Then Exit Sub
 
-        _Loom.Calculate(CInt(TB_Pitch.Text), CInt(TB_Span.Text), 270)
-        TB_InnerRad.Text = CStr(CInt(_Loom.Radius))
+        _ArcSegmentCalc.Calculate(CInt(TB_Pitch.Text), CInt(TB_Span.Text), 270)
+        TB_InnerRad.Text = CStr(CInt(_ArcSegmentCalc.Radius))
         RefreshOuterRadiusText(Nothing, Nothing)
-        TB_StartAngle.Text = CStr(CInt(_Loom.StartAngle))
-        TB_EndAngle.Text = CStr(CInt(_Loom.EndAngle))
+        TB_StartAngle.Text = CStr(CInt(_ArcSegmentCalc.StartAngle))
+        TB_EndAngle.Text = CStr(CInt(_ArcSegmentCalc.EndAngle))
 
     End Sub
 
@@ -139,11 +139,11 @@ Partial Public Class Window_Brick
 
         ' In span mode the radius and angles are derived, so they are refreshed as soon as the
         ' mode is chosen.
-        _Loom.Calculate(CInt(TB_Pitch.Text), CInt(TB_Span.Text), 270)
-        TB_InnerRad.Text = CStr(CInt(_Loom.Radius))
+        _ArcSegmentCalc.Calculate(CInt(TB_Pitch.Text), CInt(TB_Span.Text), 270)
+        TB_InnerRad.Text = CStr(CInt(_ArcSegmentCalc.Radius))
         RefreshOuterRadiusText(Nothing, Nothing)
-        TB_StartAngle.Text = CStr(CInt(_Loom.StartAngle))
-        TB_EndAngle.Text = CStr(CInt(_Loom.EndAngle))
+        TB_StartAngle.Text = CStr(CInt(_ArcSegmentCalc.StartAngle))
+        TB_EndAngle.Text = CStr(CInt(_ArcSegmentCalc.EndAngle))
 
     End Sub
 

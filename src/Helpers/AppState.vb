@@ -45,7 +45,7 @@ Partial Public Module AppState
     ''' <summary>
     ''' The arc calculator: Calculate stores radius and angles, CalculateSize reads them back.
     ''' </summary>
-    Public _Loom As New Class_ArcSegmentCalc
+    Public _ArcSegmentCalc As New Class_ArcSegmentCalc
 
     ''' <summary>
     ''' Structure kinds kept in the Tag of the CB_Structure items. CSTRUCT is the arc, whose outer

@@ -1036,10 +1036,10 @@ Partial Module BrickWallRenderer
                         angle = angle + stepAngle
                     Loop
 
-                    ' Arches up to 180° are cut down to the rectangle _Loom.CalculateSize returns, and
+                    ' Arches up to 180° are cut down to the rectangle _ArcSegmentCalc.CalculateSize returns, and
                     ' the target is replaced by a new bitmap of that size.
                     If arcAngle <= 180 Then
-                        trimRect = AppState._Loom.CalculateSize(CShort(wallWidth), CShort(wallHeight), CShort(outerEdge - innerRadius), AppState.MainWindow.Sld_Scale.Value, -1, 0, 270, CShort(arcAngle))
+                        trimRect = AppState._ArcSegmentCalc.CalculateSize(CShort(wallWidth), CShort(wallHeight), CShort(outerEdge - innerRadius), AppState.MainWindow.Sld_Scale.Value, -1, 0, 270, CShort(arcAngle))
 
                         visual = New DrawingVisual
                         cropCtx = visual.RenderOpen()
