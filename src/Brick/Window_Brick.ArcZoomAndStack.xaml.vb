@@ -32,7 +32,7 @@ Partial Public Class Window_Brick
         AppState.OnToolTipOpening(e, o)
     End Sub
 
-    Private Sub ZoomImageOnWheel(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_GrooveTex.MouseWheel
+    Private Sub ZoomImageOnWheelGrooveTex(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_GrooveTex.MouseWheel
         ZoomImage(e, o)
     End Sub
 
@@ -41,12 +41,12 @@ Partial Public Class Window_Brick
 
     End Sub
 
-    Private Sub ZoomImageOnWheelScroll(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_ColTex2.MouseWheel
+    Private Sub ZoomImageOnWheelColTex2(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_ColTex2.MouseWheel
         ZoomImage(e, o)
 
     End Sub
 
-    Private Sub ZoomImageOnWheelRelay(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_ColTex3.MouseWheel
+    Private Sub ZoomImageOnWheelColTex3(ByVal e As Object, ByVal o As System.Windows.Input.MouseWheelEventArgs) Handles Img_ColTex3.MouseWheel
         ZoomImage(e, o)
     End Sub
 

@@ -31,7 +31,7 @@ Partial Public Class Window_Brick
     ''' <summary>
     ''' Every tooltip handler here passes its sender to the same shared routine.
     ''' </summary>
-    Private Sub ForwardToolTipOpened(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_ShowRef.ToolTipOpening
+    Private Sub ForwardToolTipShowRef(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles ChB_ShowRef.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
@@ -65,7 +65,7 @@ Partial Public Class Window_Brick
 
 #Region " FATHER Variance "
 
-    Private Sub ForwardToolTipShown(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_Variance.ToolTipOpening
+    Private Sub ForwardToolTipVariance(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles Sld_Variance.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
@@ -96,13 +96,13 @@ Partial Public Class Window_Brick
         Helpers.AppState.RestrictText(CType(e, TextBox), ResourceStrings.StringTable.GetString(11660))
     End Sub
 
-    Private Sub ForwardToolTipHover(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles TB_2CRCnt.ToolTipOpening
+    Private Sub ForwardToolTip2CRCnt(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles TB_2CRCnt.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
 #End Region
 
-    Private Sub ForwardToolTipPreview(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles SP_RCnt.ToolTipOpening
+    Private Sub ForwardToolTipRCnt(ByVal e As Object, ByVal o As ToolTipEventArgs) Handles SP_RCnt.ToolTipOpening
         Helpers.AppState.OnToolTipOpening(e, o)
     End Sub
 
